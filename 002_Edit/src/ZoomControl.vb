@@ -1,0 +1,28 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+Imports System.Windows.Forms
+
+Public Class ZoomControl
+    Private zoom_Converter As MeasureConverter = MeasureConverter.Instance
+    Private zoom_Values() As UInteger
+
+    Public Sub New()
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Enum.GetValues sorts by value, not by declaration order. So zoom_Values runs
+        ' ascending from 10 to 200 and holds 21 entries, 25 included.
+        zoom_Values = CType(System.Enum.GetValues(GetType(ZoomEnum)), UInteger())
+        Me.ResizeTrackBar.Minimum = 0
+        Me.ResizeTrackBar.Maximum = zoom_Values.GetLength(0)
+        ' Add any initialization after the InitializeComponent() call.
+    End Sub
+
+    Private Sub ResizeTrackBar_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles ResizeTrackBar.Scroll
+        ' The slider position is scaled by ten. For example, position 15 gives 150 and shows
+        ' OneAndAHalf. A product with no matching member prints as its number.
+        Dim current As ZoomEnum = CType(ResizeTrackBar.Value * 10, ZoomEnum)
+        SizeLabel.Text = current.ToString
+    End Sub
+End Class
