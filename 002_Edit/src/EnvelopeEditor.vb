@@ -155,12 +155,12 @@ Public Class EnvelopeEditor
 #Region "! Private methods !"
     Private Sub UpdateSizers()
         If h_sizer IsNot Nothing Then
-            h_sizer.Measure = env_Document.TotalWidthInCentimeters.ToString & " cm"
             h_sizer.Width = Me.Width
+            h_sizer.Measure = env_Document.TotalWidthInCentimeters.ToString & " cm"
         End If
         If v_sizer IsNot Nothing Then
-            v_sizer.Measure = env_Document.TotalHeightInCentimeters.ToString & " cm"
             v_sizer.Height = Me.Height
+            v_sizer.Measure = env_Document.TotalHeightInCentimeters.ToString & " cm"
         End If
     End Sub
     Private Sub RebindDocument() Handles Me.Rebind
@@ -326,7 +326,7 @@ Public Class EnvelopeEditor
     Public Sub AddImageFromFile(ByVal imageFileName As String)
         Try
             Dim bmp As Bitmap = Bitmap.FromFile(imageFileName, True)
-            Dim splitted As String() = imageFileName.Split("\"c)
+            Dim splitted As String() = imageFileName.Split("\"c, "/"c)
             Dim Name As String = splitted(splitted.Length - 1)
             Dim Ans As MovablePicture = env_Document.AddImage(bmp, Name)
             Ans.Parent = Me
@@ -558,6 +558,7 @@ Public Class EnvelopeEditor
         env_OnScreen_Vertices = New EnvelopeVerticesFromCentimetersToScreenPoints(env_Document)
         env_Printable_Vertices = New EnvelopeVerticesFromCentimetersToDocumentPoints(env_Document)
         env_Shaper = New EnvelopeVectorRender(env_OnScreen_Vertices)
+        env_Shaper.Presets = {New FlagPreset With {.PresetName = "Standard Display", .PresetFlags = {New Flag("SafeMask", safeMask), New Flag("ShowBottom", showBottom), New Flag("ShowStamp", showStamp)}}}
         env_Render = New EnvelopeRasterRender
 
         env_Render.env_Shaper = env_Shaper

@@ -355,4 +355,22 @@ Friend Module ImageFunctions
         Return output.ToArray
     End Function
 
+    ''' <summary>
+    ''' Draws Source onto the parallelogram of Corners (upper-left, upper-right, lower-left), as
+    ''' the three-point DrawImage does, but through the world transform: Mono's GDI+ leaves the
+    ''' transform out of the three-point form, so a turned page would lose it.
+    ''' </summary>
+    Sub DrawImageOnParallelogram(ByVal Target As Graphics, ByVal Source As Image, ByVal Corners() As Drawing.Point)
+        Dim Saved As Matrix = Target.Transform
+        Dim Frame As New Rectangle(0, 0, Source.Width, Source.Height)
+        ' Composed here and set whole: Mono's GDI+ loses the clip when a page unit is in force
+        ' and MultiplyTransform is used.
+        Using Placing As New Matrix(Frame, New Drawing.Point() {Corners(0), Corners(1), Corners(2)})
+            Placing.Multiply(Saved, MatrixOrder.Append)
+            Target.Transform = Placing
+        End Using
+        Target.DrawImage(Source, Frame)
+        Target.Transform = Saved
+    End Sub
+
 End Module

@@ -4,6 +4,8 @@ Partial Class MovableLabel
         If m_ResizedToScreenLabelImage IsNot Nothing Then m_ResizedToScreenLabelImage.Dispose()
         If m_RenderedText IsNot Nothing Then m_RenderedText.Dispose()
         If m_OriginalLabelImage IsNot Nothing Then m_OriginalLabelImage.Dispose()
+        ' Off the shared converter, so a later zoom does not redraw the freed images.
+        m_Convert = Nothing
         MyBase.Dispose()
     End Sub
 

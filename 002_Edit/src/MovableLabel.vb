@@ -493,7 +493,9 @@ Imports System.Runtime.Serialization
         ' and the second at fontsize + 30.
         Dim currenty As Int32 = m_InitialLineSpacing - m_LineSpacing
         Dim maxwidth As Int32 = 10
-        Dim localfont As Font = m_Font.Clone
+        ' Sized in pixels of the 300 dpi bitmap, so the measure below is in those pixels on every
+        ' platform, whatever resolution it reads for the measuring bitmap.
+        Dim localfont As New Font(m_Font.FontFamily, fontsize, m_Font.Style, GraphicsUnit.Pixel)
         ' This bitmap is used only for measuring. With PageUnit Document, MeasureString returns
         ' widths in 1/300 inch, the same unit as the pixels of the 300 dpi label bitmap built
         ' below.
@@ -526,6 +528,19 @@ Imports System.Runtime.Serialization
         gpath.Dispose()
         RaiseEvent doLabelResize()
     End Sub
+    ''' <summary>
+    ''' Brings the 300 dpi text bitmap to the screen scale, sets the unrotated corners (upper-left,
+    ''' upper-right, lower-left, lower-right) and hands on to the rotation.
+    ''' </summary>
+    Private Sub MakeOnScreenBuffer()
+        m_OriginalImage_Screen_Width = Math.Max(1, m_Convert.DocumentToScreenPointsX(m_OriginalImage_Doc_Width))
+        m_OriginalImage_Screen_Height = Math.Max(1, m_Convert.DocumentToScreenPointsY(m_OriginalImage_Doc_Height))
+        If m_ResizedToScreenLabelImage IsNot Nothing Then m_ResizedToScreenLabelImage.Dispose()
+        m_ResizedToScreenLabelImage = New Bitmap(m_OriginalLabelImage, m_OriginalImage_Screen_Width, m_OriginalImage_Screen_Height)
+        m_Resized_OnScreen_ImageVertices = {New Point(0, 0), New Point(m_OriginalImage_Screen_Width, 0), New Point(0, m_OriginalImage_Screen_Height), New Point(m_OriginalImage_Screen_Width, m_OriginalImage_Screen_Height)}
+        m_Resized_Document_ImageVertices = {New Point(0, 0), New Point(m_OriginalImage_Doc_Width, 0), New Point(0, m_OriginalImage_Doc_Height), New Point(m_OriginalImage_Doc_Width, m_OriginalImage_Doc_Height)}
+        RaiseEvent doLabelRotate()
+    End Sub
     Public Sub DrawOnScreen(ByRef drawBuffer As Graphics) Implements IMovable.DrawOnScreen
         If m_OriginalLabelImage IsNot Nothing Then
             drawBuffer.DrawImage(m_RenderedText, Me.Location)
@@ -537,7 +552,7 @@ Imports System.Runtime.Serialization
             ' The parallelogram overload of DrawImage takes exactly three points, so the fourth
             ' corner is dropped.
             ReDim Preserve Parallellogramma(2)
-            drawBuffer.DrawImage(m_OriginalLabelImage, Parallellogramma)
+            ImageFunctions.DrawImageOnParallelogram(drawBuffer, m_OriginalLabelImage, Parallellogramma)
         End If
     End Sub
 #End Region
@@ -561,6 +576,8 @@ Imports System.Runtime.Serialization
         ' Attached here rather than with Handles, so renders raised earlier in New, such as the
         ' one from FontFace, do not reach MakeOnScreenBuffer through this handler.
         AddHandler doLabelResize, AddressOf MakeOnScreenBuffer
+        ' The first render has passed, so the first screen image is made here.
+        RaiseEvent doLabelResize()
     End Sub
     Public Sub Remove()
         If IsManaged() Then
@@ -883,9 +900,16 @@ Imports System.Runtime.Serialization
         Catch ex As Exception
             localversion = 0
         End Try
-        ' This is assigned straight to the field, without rendering. The FontFace set on the next
-        ' line renders with these lines, so Text must be read before Font.
+        ' This is assigned straight to the field, without rendering. The FontFace set below
+        ' renders with these lines and spacings, so both must be read before Font.
         Me.m_Lines = CType(info.GetValue("Text", GetType(List(Of String))), List(Of String))
+        ' Spacing values are present only from version 2. Older data keeps the defaults of 0, 30
+        ' and 30.
+        If localversion > 1 Then
+            m_LineSpacing = info.GetInt16("LineSpacing")
+            m_InitialLineSpacing = info.GetInt16("IntialLineSpacing")
+            m_FinalLineSpacing = info.GetInt16("FinalLineSpacing")
+        End If
         Me.FontFace = CType(info.GetValue("Font", GetType(Font)), Font)
         Me.FontColor = CType(info.GetValue("Color", GetType(Color)), Color)
         ' Rotation is written as an Int32 but read with GetInt16. The stored value is always 0 to
@@ -896,13 +920,6 @@ Imports System.Runtime.Serialization
         ' position is applied after them, so it replaces that shift.
         Me.Position = CType(info.GetValue("Position", Me.Position.GetType), Point)
         Me.Nome = CType(info.GetString("Name"), String)
-        ' Spacing values are present only from version 2. Older data keeps the defaults of 0, 30
-        ' and 30.
-        If localversion > 1 Then
-            m_LineSpacing = info.GetInt16("LineSpacing")
-            m_InitialLineSpacing = info.GetInt16("IntialLineSpacing")
-            m_FinalLineSpacing = info.GetInt16("FinalLineSpacing")
-        End If
     End Sub
 
     Public Function GetSerializer() As DataBlock

@@ -12,6 +12,8 @@ Partial Class MovablePicture
         If Not (Me.m_OriginalImage Is Nothing) Then Me.m_OriginalImage.Dispose()
         If Not (Me.m_ResizedImage Is Nothing) Then Me.m_ResizedImage.Dispose()
         If Not (Me.m_ImageBuffer Is Nothing) Then Me.m_ImageBuffer.Dispose()
+        ' Off the shared converter, so a later zoom does not redraw the freed images.
+        Me.m_Convert = Nothing
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
         End If

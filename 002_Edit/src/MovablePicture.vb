@@ -599,6 +599,22 @@ Partial Public Class MovablePicture
         Me.m_OriginalImage_Screen_Width = Me.m_Convert.DocumentToScreenPointsX(CInt(Me.m_OriginalImage.Width * DocumentResolution / Me.m_OriginalImage.VerticalResolution))
         RaiseEvent doImageResize()
     End Sub
+    ''' <summary>
+    ''' Scales the measured original to the screen and the document, makes the screen-sized
+    ''' copy and its unrotated corners (upper-left, upper-right, lower-left, lower-right), then
+    ''' hands on to the rotation.
+    ''' </summary>
+    Private Sub ImageResized()
+        Me.m_ScaledOnScreenWidth = Math.Max(1, CInt(Me.m_OriginalImage_Screen_Width * Me.m_ScaleX))
+        Me.m_ScaledOnScreenHeight = Math.Max(1, CInt(Me.m_OriginalImage_Screen_Height * Me.m_ScaleY))
+        Me.m_ScaledDocWidth = CInt(Me.m_OriginalImage_Doc_Width * Me.m_ScaleX)
+        Me.m_ScaledDocHeight = CInt(Me.m_OriginalImage_Doc_Height * Me.m_ScaleY)
+        If Not (Me.m_ResizedImage Is Nothing) Then Me.m_ResizedImage.Dispose()
+        Me.m_ResizedImage = New Bitmap(Me.m_OriginalImage, Me.m_ScaledOnScreenWidth, Me.m_ScaledOnScreenHeight)
+        Me.m_Resized_OnScreen_ImageVertices = New Point() {New Point(0, 0), New Point(Me.m_ScaledOnScreenWidth, 0), New Point(0, Me.m_ScaledOnScreenHeight), New Point(Me.m_ScaledOnScreenWidth, Me.m_ScaledOnScreenHeight)}
+        Me.m_Resized_Document_ImageVertices = New Point() {New Point(0, 0), New Point(Me.m_ScaledDocWidth, 0), New Point(0, Me.m_ScaledDocHeight), New Point(Me.m_ScaledDocWidth, Me.m_ScaledDocHeight)}
+        RaiseEvent doImageRotate()
+    End Sub
     Public Sub DrawOnScreen(ByRef drawBuffer As Graphics) Implements IMovable.DrawOnScreen
         If Not (Me.m_ImageBuffer Is Nothing) Then
             drawBuffer.DrawImage(Me.m_ImageBuffer, Me.Location)
@@ -613,7 +629,7 @@ Partial Public Class MovablePicture
             ReDim Preserve vertici(2)
             ' Draws the full-resolution source, not the screen-sized buffer, at document
             ' coordinates.
-            drawBuffer.DrawImage(Me.m_OriginalImage, vertici)
+            ImageFunctions.DrawImageOnParallelogram(drawBuffer, Me.m_OriginalImage, vertici)
         End If
     End Sub
 

@@ -12,10 +12,11 @@ Public Class ZoomControl
         InitializeComponent()
 
         ' Enum.GetValues sorts by value, not by declaration order. So zoom_Values runs
-        ' ascending from 10 to 200 and holds 21 entries, 25 included.
+        ' ascending from 10 to 200 and holds 21 entries, 25 included. Positions 1 to 20 give
+        ' the members 10 to 200 in steps of ten.
         zoom_Values = CType(System.Enum.GetValues(GetType(ZoomEnum)), UInteger())
-        Me.ResizeTrackBar.Minimum = 0
-        Me.ResizeTrackBar.Maximum = zoom_Values.GetLength(0)
+        Me.ResizeTrackBar.Minimum = 1
+        Me.ResizeTrackBar.Maximum = zoom_Values.GetLength(0) - 1
         ' Add any initialization after the InitializeComponent() call.
     End Sub
 
@@ -24,5 +25,6 @@ Public Class ZoomControl
         ' OneAndAHalf. A product with no matching member prints as its number.
         Dim current As ZoomEnum = CType(ResizeTrackBar.Value * 10, ZoomEnum)
         SizeLabel.Text = current.ToString
+        zoom_Converter.ScreenZoom = current
     End Sub
 End Class
