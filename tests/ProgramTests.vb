@@ -72,6 +72,7 @@ Public Class ProgramTests
             picture.Position = New Point(600, 700)
             picture.Rotation = 30
             ClickMenu(window, "menu_StandardDisplay")
+            editor.Envelope.MargineSinistro = 1.2F
             editor.EnvelopeSaveDialog.FileName = file
             Using answer As New DialogAnswer(DialogResult.OK)
                 ClickMenu(window, "menu_SaveAs")
@@ -93,6 +94,7 @@ Public Class ProgramTests
                 Assert.Equal(label.LineSpacing, label2.LineSpacing)
                 Assert.Equal({picture.Nome, label.Nome}, Find(Of DocumentExplorer)(other, "DocumentExplorer1").Items.Cast(Of String))
                 Assert.Equal("Standard Display", opened.EnvelopeOnScreenShape.Preset)
+                Assert.Equal(1.2F, opened.Envelope.MargineSinistro)
                 Assert.Same(opened.Envelope, Find(Of PropertyGrid)(other, "EnvelopeGrid").SelectedObject)
 
                 ' Save writes again to the file it opened, asking nothing.

@@ -61,15 +61,16 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' A PNG of one colour at 300 dpi, in the temporary folder.
+    ''' A PNG of one colour at 96 dpi (so 96 pixels are 300 doc points), alone in a new temporary folder.
     ''' </summary>
     Public Function ImageFile(ByVal colour As Color, ByVal width As Integer, ByVal height As Integer) As String
-        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".png")
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim path As String = IO.Path.Combine(folder, "picture.png")
         Using picture As New Bitmap(width, height)
             Using g As Graphics = Graphics.FromImage(picture)
                 g.Clear(colour)
             End Using
-            picture.SetResolution(300, 300)
             picture.Save(path, Imaging.ImageFormat.Png)
         End Using
         Return path
@@ -78,15 +79,16 @@ Public Module Ui
 End Module
 
 ''' <summary>
-''' While it lives, answers every modal window that opens: it keeps the window's message and
-''' clicks the button that gives or names Answer, or else the window's accept button, or closes it.
+''' While it lives, answers every modal window that opens: it keeps the window's message and,
+''' until the window goes, clicks the button that gives or names Answer, or else the window's
+''' accept button, or closes it.
 ''' </summary>
 Public Class DialogAnswer
     Implements IDisposable
 
     Private WithEvents Ticker As New Timer With {.Interval = 100}
     Private ReadOnly Answer As DialogResult
-    Private ReadOnly Answered As New HashSet(Of Form)
+    Private ReadOnly Seen As New Dictionary(Of Form, Integer)
     Public ReadOnly Messages As New List(Of String)
 
     Public Sub New(ByVal answer As DialogResult)
@@ -96,9 +98,16 @@ Public Class DialogAnswer
 
     Private Sub AnswerOpenDialogs() Handles Ticker.Tick
         For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If Not dialog.Modal OrElse Not Answered.Add(dialog) Then Continue For
+            If Not dialog.Modal Then Continue For
             Dim message As FieldInfo = dialog.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Messages.Add(If(message Is Nothing, dialog.Text, CStr(message?.GetValue(dialog))))
+            If Not Seen.ContainsKey(dialog) Then
+                Seen(dialog) = 0
+                Messages.Add(If(message Is Nothing, dialog.Text, CStr(message?.GetValue(dialog))))
+            End If
+            ' Mono's file dialog draws thumbnails on a thread of its own for a moment after it
+            ' opens, and an answer given then locks it up.
+            Seen(dialog) += 1
+            If Seen(dialog) < 4 Then Continue For
             Dim choice As Button = dialog.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.DialogResult = Answer OrElse b.Text = Answer.ToString)
             If choice IsNot Nothing Then
                 choice.PerformClick()
