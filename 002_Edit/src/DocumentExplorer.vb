@@ -96,6 +96,8 @@ Public Class DocumentExplorer
 
         If Not MyProperties Is Nothing Then
             MyProperties.SelectedObject = MyMovables.GetSelection
+            ' Mono's grid keeps showing the old values when handed the same object again.
+            MyProperties.Refresh()
         End If
 
     End Sub
