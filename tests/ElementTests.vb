@@ -58,6 +58,8 @@ Public Class ElementTests
             Dim label As MovableLabel = DirectCast(Elements(window)(1), MovableLabel)
             Assert.Equal({"Text block 1", "Text block 2"}, Rows(window))
             Assert.Equal({"Add Text"}, label.GetLines)
+            ' Eight letters of a 1 cm font: the block is as wide as the text it shows.
+            Assert.InRange(label.LarghezzaCm, 3.5F, 6.0F)
             Assert.Equal(New Point(0, 0), label.Position)
             Assert.True(label.Width > 0 AndAlso label.Height > 0)
             Using drawn As New Bitmap(EditorOf(window).Width, EditorOf(window).Height)
@@ -185,6 +187,11 @@ Public Class ElementTests
             Assert.Same(back, editor.GetMovables.GetSelection)
             ' The corner of its box lies outside the turned shape: nothing there.
             Assert.Null(editor.Get_Target(back.PointToScreen(New Point(back.Width - 3, 3))))
+            editor.AddLabel()
+            Dim label As MovableLabel = DirectCast(Elements(window)(2), MovableLabel)
+            label.Position = New Point(1500, 1200)
+            Assert.Same(label, editor.Get_Target(label.PointToScreen(New Point(label.Width \ 2, label.Height \ 2))))
+            Assert.Null(editor.Get_Target(label.PointToScreen(New Point(label.Width + 5, label.Height \ 2))))
         End Using
     End Sub
 
