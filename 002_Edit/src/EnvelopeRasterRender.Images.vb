@@ -29,16 +29,16 @@ Partial Public Class EnvelopeRasterRender
         Using g As Graphics = Graphics.FromImage(image)
             ' Lines on the far edges are pulled one pixel in, so they stay inside the image.
             g.ScaleTransform((image.Width - 1) / image.Width, (image.Height - 1) / image.Height)
-            If showPrimaryOutline Then g.DrawLines(Pens.Black, env_Shaper.GetEnvelopePoints)
+            Dim edge As Point() = env_Shaper.GetEnvelopePoints
+            If showPrimaryOutline Then g.DrawLines(Pens.Black, edge)
             If showSecondaryOutline AndAlso env_Shaper.HasWindow Then
                 g.DrawLines(Pens.DimGray, env_Shaper.GetMaskAreaPoints)
                 g.DrawLines(Pens.DarkGray, env_Shaper.GetMaskOuterAreaPoints)
             End If
             If showDelimiter Then
-                Dim fold As Point() = env_Shaper.GetEnvelopePoints
                 Using dashed As New Pen(Color.Gray)
                     dashed.DashStyle = DashStyle.Dash
-                    g.DrawLine(dashed, fold(1), fold(4))
+                    g.DrawLine(dashed, edge(1), edge(4))
                 End Using
             End If
         End Using

@@ -18,15 +18,20 @@ Partial Public Class EnvelopeVectorRender
     End Function
 
     ''' <summary>
-    ''' The envelope's edge: the flap's top edge centred above the front, its sides running down
-    ''' to the front's top corners, then the front.
+    ''' Closes the envelope's shape in the same order: the flap's top edge from flapLeft to
+    ''' flapRight at top, its sides running down to the front's top corners at fold, then the front.
+    ''' </summary>
+    Private Shared Function MakeOutline(ByVal flapLeft As Single, ByVal flapRight As Single, ByVal top As Single, ByVal left As Single, ByVal right As Single, ByVal fold As Single, ByVal bottom As Single) As Point()
+        Return New Point() {New Point(flapLeft, top), New Point(left, fold), New Point(left, bottom), New Point(right, bottom), _
+                            New Point(right, fold), New Point(flapRight, top), New Point(flapLeft, top)}
+    End Function
+
+    ''' <summary>
+    ''' The envelope's edge, its flap centred above the front.
     ''' </summary>
     Public Function GetEnvelopePoints() As Point()
         With env_source
-            Return New Point() {New Point(.HalfTotalWidth - .HalfPatWidth, 0), New Point(0, .pat_Y_Limit), _
-                                New Point(0, .TotalHeight), New Point(.TotalWidth, .TotalHeight), _
-                                New Point(.TotalWidth, .pat_Y_Limit), New Point(.HalfTotalWidth + .HalfPatWidth, 0), _
-                                New Point(.HalfTotalWidth - .HalfPatWidth, 0)}
+            Return MakeOutline(.HalfTotalWidth - .HalfPatWidth, .HalfTotalWidth + .HalfPatWidth, 0, 0, .TotalWidth, .pat_Y_Limit, .TotalHeight)
         End With
     End Function
 
@@ -35,10 +40,8 @@ Partial Public Class EnvelopeVectorRender
     ''' </summary>
     Friend Function GetPrintableAreaPoints() As Point()
         With env_source
-            Return New Point() {New Point(.HalfTotalWidth - .HalfInternalPatWidth, .TopMargin), New Point(.LeftMargin, .pat_Y_Limit), _
-                                New Point(.LeftMargin, .pat_Y_Limit + .InternalFrontHeight), New Point(.LeftMargin + .InternalFrontWidth, .pat_Y_Limit + .InternalFrontHeight), _
-                                New Point(.LeftMargin + .InternalFrontWidth, .pat_Y_Limit), New Point(.HalfTotalWidth + .HalfInternalPatWidth, .TopMargin), _
-                                New Point(.HalfTotalWidth - .HalfInternalPatWidth, .TopMargin)}
+            Return MakeOutline(.HalfTotalWidth - .HalfInternalPatWidth, .HalfTotalWidth + .HalfInternalPatWidth, .TopMargin, _
+                               .LeftMargin, .LeftMargin + .InternalFrontWidth, .pat_Y_Limit, .pat_Y_Limit + .InternalFrontHeight)
         End With
     End Function
 
