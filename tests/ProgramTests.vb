@@ -139,10 +139,20 @@ Public Class ProgramTests
             box.Text = "Add Text, and more" & vbCrLf & "Second"
             Assert.Equal({"Add Text, and more", "Second"}, label.GetLines)
             Assert.True(label.LarghezzaPt > width)
+            ' Typed key by key at the caret, an Enter ending the first line as Mono's box inserts it.
+            box.SelectAll()
+            For Each key As Char In "Mario Rossi" & vbLf & "Via Roma 1"
+                box.SelectedText = key
+            Next
+            Assert.Equal({"Mario Rossi", "Via Roma 1"}, box.Lines)
+            Assert.Equal({"Mario Rossi", "Via Roma 1"}, label.GetLines)
             explorer.SelectedIndex = 0
             explorer.SelectChild()
             Assert.False(box.Enabled)
             Assert.Equal("", box.Text)
+            explorer.SelectedIndex = 1
+            explorer.SelectChild()
+            Assert.Equal({"Mario Rossi", "Via Roma 1"}, box.Lines)
         End Using
     End Sub
 

@@ -5,6 +5,7 @@
 Public Class MainWindow
 
     Private showingLines As Boolean = False
+    Private editingLines As Boolean = False
 
     Public Sub New()
         InitializeComponent()
@@ -25,6 +26,8 @@ Public Class MainWindow
 
 #Region "Text block lines"
     Private Sub ShowLines() Handles ElementGrid.SelectedObjectsChanged
+        ' The grid is handed the block again for each line typed: the box keeps what is typed.
+        If editingLines Then Return
         Dim label As MovableLabel = TryCast(ElementGrid.SelectedObject, MovableLabel)
         showingLines = True
         LinesTextBox.Enabled = label IsNot Nothing
@@ -39,7 +42,9 @@ Public Class MainWindow
     Private Sub EditLines() Handles LinesTextBox.TextChanged
         Dim label As MovableLabel = TryCast(ElementGrid.SelectedObject, MovableLabel)
         If Not showingLines AndAlso label IsNot Nothing Then
+            editingLines = True
             label.SetLines(New List(Of String)(LinesTextBox.Lines))
+            editingLines = False
         End If
     End Sub
 #End Region
