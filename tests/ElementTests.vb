@@ -35,6 +35,15 @@ Public Class ElementTests
             Assert.Equal(25.0F, picture.ScalaOrizzontale)
             Assert.Same(EditorOf(window), picture.Parent)
             Assert.Equal({picture.Nome}, Rows(window))
+            ' A JPEG that reports no resolution is measured at the screen's 96 dpi.
+            Dim jpeg As String = ImageFile(Color.Red, 384, 192, Imaging.ImageFormat.Jpeg)
+            FieldOf(Of OpenFileDialog)(window, "ImageOpenDialog").FileName = jpeg
+            Using answer As New DialogAnswer(DialogResult.OK)
+                ClickMenu(window, "menu_AddImage")
+            End Using
+            Dim second As MovablePicture = DirectCast(Elements(window)(1), MovablePicture)
+            Assert.Equal("Image 2: picture.jpeg", second.Nome)
+            Assert.Equal({300, 150}, {second.LarghezzaPt, second.AltezzaPt})
         End Using
     End Sub
 

@@ -60,7 +60,7 @@ Public Class ProgramTests
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".env")
         Using window As MainWindow = ShownWindow()
             Dim editor As EnvelopeEditor = EditorOf(window)
-            editor.AddImageFromFile(ImageFile(Color.Red, 300, 150))
+            editor.AddImageFromFile(ImageFile(Color.Red, 300, 150, Imaging.ImageFormat.Jpeg))
             ClickMenu(window, "menu_AddText")
             Dim label As MovableLabel = DirectCast(editor.GetMovables.List(1), MovableLabel)
             editor.GetMovables.Choose(label)
@@ -78,7 +78,7 @@ Public Class ProgramTests
                 ClickMenu(window, "menu_SaveAs")
             End Using
             Assert.Equal(file, editor.Filename)
-            Dim saved As New List(Of String) From {picture.Position.ToString, picture.Rotation.ToString, picture.LarghezzaPt.ToString, label.Position.ToString, label.Rotation.ToString, label.LarghezzaPt.ToString, label.AltezzaPt.ToString}
+            Dim saved As New List(Of String) From {picture.Position.ToString, picture.Rotation.ToString, picture.LarghezzaPt.ToString, picture.AltezzaPt.ToString, label.Position.ToString, label.Rotation.ToString, label.LarghezzaPt.ToString, label.AltezzaPt.ToString}
 
             Using other As MainWindow = ShownWindow()
                 Dim opened As EnvelopeEditor = EditorOf(other)
@@ -89,7 +89,7 @@ Public Class ProgramTests
                 Dim elements As List(Of IMovable) = opened.GetMovables.List
                 Dim picture2 As MovablePicture = DirectCast(elements(0), MovablePicture)
                 Dim label2 As MovableLabel = DirectCast(elements(1), MovableLabel)
-                Assert.Equal(saved, New List(Of String) From {picture2.Position.ToString, picture2.Rotation.ToString, picture2.LarghezzaPt.ToString, label2.Position.ToString, label2.Rotation.ToString, label2.LarghezzaPt.ToString, label2.AltezzaPt.ToString})
+                Assert.Equal(saved, New List(Of String) From {picture2.Position.ToString, picture2.Rotation.ToString, picture2.LarghezzaPt.ToString, picture2.AltezzaPt.ToString, label2.Position.ToString, label2.Rotation.ToString, label2.LarghezzaPt.ToString, label2.AltezzaPt.ToString})
                 Assert.Equal({"Dear Sir", "Main street"}, label2.GetLines)
                 Assert.Equal(label.LineSpacing, label2.LineSpacing)
                 Assert.Equal({picture.Nome, label.Nome}, Find(Of DocumentExplorer)(other, "DocumentExplorer1").Items.Cast(Of String))

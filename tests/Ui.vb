@@ -61,17 +61,19 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' A PNG of one colour at 96 dpi (so 96 pixels are 300 doc points), alone in a new temporary folder.
+    ''' A picture of one colour, alone in a new temporary folder: a PNG at 96 dpi (so 96 pixels are
+    ''' 300 doc points), or a JPEG, which Mono writes with no resolution.
     ''' </summary>
-    Public Function ImageFile(ByVal colour As Color, ByVal width As Integer, ByVal height As Integer) As String
+    Public Function ImageFile(ByVal colour As Color, ByVal width As Integer, ByVal height As Integer, Optional ByVal format As Imaging.ImageFormat = Nothing) As String
+        format = If(format, Imaging.ImageFormat.Png)
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(folder)
-        Dim path As String = IO.Path.Combine(folder, "picture.png")
+        Dim path As String = IO.Path.Combine(folder, "picture." & format.ToString.ToLower)
         Using picture As New Bitmap(width, height)
             Using g As Graphics = Graphics.FromImage(picture)
                 g.Clear(colour)
             End Using
-            picture.Save(path, Imaging.ImageFormat.Png)
+            picture.Save(path, format)
         End Using
         Return path
     End Function

@@ -337,10 +337,13 @@ Partial Public Class MovablePicture
             Else
                 Me.m_OriginalImage = Value
 
-                ' Converts pixels to 300-dpi document units using the image's own resolution.
+                ' Converts pixels to 300-dpi document units using the image's own resolution, or
+                ' the screen's where the image reports none (as Mono does for a JPEG without one).
                 ' For example, 600 px at 72 dpi gives 600 * 300 / 72 = 2500.
-                Me.m_OriginalImage_Doc_Height = CInt(Me.m_OriginalImage.Height * DocumentResolution / Me.m_OriginalImage.HorizontalResolution)
-                Me.m_OriginalImage_Doc_Width = CInt(Me.m_OriginalImage.Width * DocumentResolution / Me.m_OriginalImage.VerticalResolution)
+                Dim horizontalDpi As Single = If(Value.HorizontalResolution > 0, Value.HorizontalResolution, Me.m_Convert.ScreenDpiX)
+                Dim verticalDpi As Single = If(Value.VerticalResolution > 0, Value.VerticalResolution, Me.m_Convert.ScreenDpiY)
+                Me.m_OriginalImage_Doc_Height = CInt(Me.m_OriginalImage.Height * DocumentResolution / horizontalDpi)
+                Me.m_OriginalImage_Doc_Width = CInt(Me.m_OriginalImage.Width * DocumentResolution / verticalDpi)
 
                 Me.BackColor = System.Drawing.Color.Transparent
                 ' A new source always starts at the surface origin.
@@ -595,8 +598,8 @@ Partial Public Class MovablePicture
     ''' before the resize step.
     ''' </summary>
     Private Sub ImageMeasure() Handles Me.doImageSizeAdaptation
-        Me.m_OriginalImage_Screen_Height = Me.m_Convert.DocumentToScreenPointsY(CInt(Me.m_OriginalImage.Height * DocumentResolution / Me.m_OriginalImage.HorizontalResolution))
-        Me.m_OriginalImage_Screen_Width = Me.m_Convert.DocumentToScreenPointsX(CInt(Me.m_OriginalImage.Width * DocumentResolution / Me.m_OriginalImage.VerticalResolution))
+        Me.m_OriginalImage_Screen_Height = Me.m_Convert.DocumentToScreenPointsY(Me.m_OriginalImage_Doc_Height)
+        Me.m_OriginalImage_Screen_Width = Me.m_Convert.DocumentToScreenPointsX(Me.m_OriginalImage_Doc_Width)
         RaiseEvent doImageResize()
     End Sub
     ''' <summary>
