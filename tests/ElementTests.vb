@@ -150,8 +150,16 @@ Public Class ElementTests
             ClickMenu(window, "menu_RemoveSelected")
             Assert.Null(editor.GetMovables.GetSelection)
             editor.GetMovables.Choose(first)
+            ' A deletion is a change, so closing or New asks first.
+            editor.EnvelopeSaveDialog.FileName = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".env")
+            Using answer As New DialogAnswer(DialogResult.OK)
+                ClickMenu(window, "menu_SaveAs")
+            End Using
             Press(first, Keys.Delete)
             Assert.Null(editor.GetMovables.GetSelection)
+            Using no As New DialogAnswer(DialogResult.No)
+                Assert.False(editor.ConfirmIfTainted())
+            End Using
             ClickContext(picture, "menu_Delete")
             Assert.Empty(Elements(window))
             Assert.Empty(Rows(window))
@@ -348,6 +356,10 @@ Public Class ElementTests
             For i As Integer = 0 To 1
                 Assert.InRange(doubled(i), 2 * screenWidths(i) - 2, 2 * screenWidths(i) + 2)
             Next
+            ' A picture not yet given its image lets the zoom pass.
+            Using empty As New MovablePicture
+                editor.GetConverter.ScreenZoom = ZoomEnum.Half
+            End Using
         End Using
     End Sub
 

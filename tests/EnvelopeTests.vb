@@ -82,6 +82,12 @@ Public Class EnvelopeTests
             Assert.Equal({Color.White, Purple, Color.White, Color.White}.Select(Function(c) c.ToArgb), colours().Select(Function(c) c.ToArgb))
             SetFlags(editor, "SafeMask")
             Assert.Equal({Color.White, Color.White, Purple, Purple}.Select(Function(c) c.ToArgb), colours().Select(Function(c) c.ToArgb))
+            ' The stamp is as wide as the X scale makes it when the two scales differ.
+            editor.GetConverter.ScreenDpiY = 192
+            Dim stamp As Point() = editor.EnvelopeOnScreenShape.GetStampAreaPoints
+            editor.GetConverter.ScreenDpiY = 96
+            Dim width As Integer = editor.GetConverter.CentimetersToScreenPointsX(editor.Envelope.StampWidth)
+            Assert.InRange(stamp(3).X - stamp(0).X, width - 1, width + 1)
         End Using
     End Sub
 

@@ -64,6 +64,9 @@ Public Class PartsTests
             CallByName(sizer, "MeasureFont", CallType.Set, New Font(FontFamily.GenericSansSerif, 10))
             CallByName(sizer, "Measure", CallType.Set, "23.2 cm")
             Assert.True(inked() > arrowOnly + 20)
+            ' The measure takes its own colour; the arrow stays blue.
+            CallByName(sizer, "MeasureColor", CallType.Set, Color.Red)
+            Assert.Equal(arrowOnly, inked())
         Next
         Using drop As New ZoomDropControl
             Assert.Empty(drop.Controls.OfType(Of ComboBox).Single.Items)
@@ -96,6 +99,13 @@ Public Class PartsTests
             shaper.Flags = {New Flag("ShowStamp", False)}
             Assert.True(shaper.Presets.Single.PresetFlags.Single.State)
             Assert.Throws(Of ArgumentException)(Sub() shaper.Flags = {New Flag("A", True), New Flag("A", False)})
+            ' The presets come back whole through the binary formatter.
+            Using stream As New IO.MemoryStream
+                Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                formatter.Serialize(stream, FlagPresetCollection.MakeFromList(shaper.Presets.ToList))
+                stream.Position = 0
+                Assert.True(DirectCast(formatter.Deserialize(stream), FlagPresetCollection)("Stamp")("ShowStamp"))
+            End Using
         End Using
     End Sub
 

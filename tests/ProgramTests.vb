@@ -104,6 +104,40 @@ Public Class ProgramTests
                     Assert.Empty(answer.Messages)
                 End Using
                 Assert.True(opened.ConfirmIfTainted())
+
+                ' A file holding anything but the editor's own blocks, or no document at all, is
+                ' refused before anything in it is made: the document stays and the file is let go.
+                Using stream As New IO.FileStream(file, IO.FileMode.Create)
+                    Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                    formatter.Serialize(stream, New List(Of DataBlock) From {New DataBlock With {.Data = New Collections.ArrayList}})
+                End Using
+                For Each refused As String In {file, ImageFile(Color.Red, 10, 10)}
+                    opened.EnvelopeOpenDialog.FileName = refused
+                    Using answer As New DialogAnswer(DialogResult.OK)
+                        ClickMenu(other, "menu_Open")
+                        Assert.Equal("Error opening file:  not a document or damaged", answer.Messages.Last)
+                    End Using
+                    Assert.Equal(2, elements.Count)
+                    Using New IO.FileStream(refused, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                    End Using
+                Next
+
+                ' Where the file's folder has gone, Save says so and the document stays changed.
+                Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+                IO.Directory.CreateDirectory(folder)
+                opened.EnvelopeSaveDialog.FileName = IO.Path.Combine(folder, "letter.env")
+                Using answer As New DialogAnswer(DialogResult.OK)
+                    ClickMenu(other, "menu_SaveAs")
+                End Using
+                IO.Directory.Delete(folder, True)
+                Press(label2, Keys.Up)
+                Using answer As New DialogAnswer(DialogResult.OK)
+                    ClickMenu(other, "menu_Save")
+                    Assert.Equal({"Error saving file:  cannot write specified file"}, answer.Messages)
+                End Using
+                Using no As New DialogAnswer(DialogResult.No)
+                    Assert.False(opened.ConfirmIfTainted())
+                End Using
             End Using
         End Using
     End Sub
@@ -190,7 +224,14 @@ Public Class ProgramTests
             Assert.Equal(editor.Width, Find(Of HSizer)(window, "HSizer1").Width)
             Assert.Equal(place, picture.Position)
             Assert.Equal(size, picture.LarghezzaPt)
-            Assert.Equal({10, 200}, {slider.Minimum * 10, slider.Maximum * 10})
+            ' Each zoom has its place, from 10 through Quarter to 200.
+            Dim shown As New List(Of String)
+            For Each position As Integer In {slider.Minimum, slider.Minimum + 2, slider.Maximum}
+                slider.Value = position
+                Raise(slider, "OnScroll", EventArgs.Empty)
+                shown.Add(Find(Of Label)(window, "SizeLabel").Text)
+            Next
+            Assert.Equal({"_10", "Quarter", "Twice"}, shown)
         End Using
     End Sub
 

@@ -222,6 +222,7 @@ Public Class EnvelopeEditor
                         MyPen.Color = Color.Gray
                         MyPen.Width = 1
                         g.DrawLines(MyPen, cs.GetMyControlShapeF)
+                        MyPen.Dispose()
                     Case EditMode.Outline
                         Dim MyPen As Pen = DirectCast(Pens.BlueViolet.Clone, Pen)
                         MyPen.DashStyle = DashStyle.Dash
@@ -235,6 +236,7 @@ Public Class EnvelopeEditor
                             MyScaledPath.Add(pt)
                         Next
                         g.DrawLines(MyPen, MyScaledPath.ToArray)
+                        MyPen.Dispose()
                     Case EditMode.ViewOrigin
                         Dim MyPen As Pen = DirectCast(Pens.BlueViolet.Clone, Pen)
                         MyPen.DashStyle = DashStyle.Dash
@@ -262,6 +264,7 @@ Public Class EnvelopeEditor
                         Dim p As New PointF(leftMost.X, topMost.Y)
                         g.DrawLine(MyPen, topMost, p)
                         g.DrawLine(MyPen, leftMost, p)
+                        MyPen.Dispose()
                 End Select
             End If
         End If
@@ -289,9 +292,10 @@ Public Class EnvelopeEditor
     Public Function Get_Target(ByVal onScreen As Point) As IMovable
         Dim hitPoint As Point = Me.PointToClient(onScreen)
         'determine which child window of the image is selected
-        Dim G As Graphics = Graphics.FromImage(New Bitmap(Me.Width, Me.Height))
+        Dim B As New Bitmap(Me.Width, Me.Height)
+        Dim G As Graphics = Graphics.FromImage(B)
         hitPoint.X = env_Convert.ScreenXToDocumentPoints(hitPoint.X)
-        hitPoint.Y = env_Convert.ScreenXToDocumentPoints(hitPoint.Y)
+        hitPoint.Y = env_Convert.ScreenYToDocumentPoints(hitPoint.Y)
         Dim curObject As Object = Nothing
         If Not env_Movables Is Nothing Then
             For Each mov As IMovable In env_Movables.List
@@ -301,6 +305,8 @@ Public Class EnvelopeEditor
                 gp.Dispose()
             Next
         End If
+        G.Dispose()
+        B.Dispose()
         Return DirectCast(curObject, IMovable)
     End Function
     Public Sub Retarget_OnMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs, ByVal onScreen As Point) Handles env_Movables.OnMouseMove
@@ -379,18 +385,22 @@ Public Class EnvelopeEditor
     End Sub
     Protected Sub DocumentSave(ByVal FileName As String)
         Dim MyFormatter As New BinaryFormatter
-        Dim MyStream As New FileStream(FileName, FileMode.Create)
-        Dim MyList As New List(Of DataBlock)
-        MyList.Add(Envelope.GetSerializer)
-        For Each o As Object In env_Movables.List
-            MyList.Add(o.GetSerializer)
-        Next
-        Dim MySettings As New EditorStatus
-        MySettings.ChosenPreset = env_Shaper.Preset
-        MyList.Add(MySettings.GetSerializer)
-        MyFormatter.Serialize(MyStream, MyList)
-        MyStream.Close()
-        MyStream.Dispose()
+        Try
+            Using MyStream As New FileStream(FileName, FileMode.Create)
+                Dim MyList As New List(Of DataBlock)
+                MyList.Add(Envelope.GetSerializer)
+                For Each o As Object In env_Movables.List
+                    MyList.Add(o.GetSerializer)
+                Next
+                Dim MySettings As New EditorStatus
+                MySettings.ChosenPreset = env_Shaper.Preset
+                MyList.Add(MySettings.GetSerializer)
+                MyFormatter.Serialize(MyStream, MyList)
+            End Using
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
+            MessageBox.Show("Error saving file:  cannot write specified file")
+            Return
+        End Try
 
         isTainted = False
     End Sub
@@ -404,11 +414,17 @@ Public Class EnvelopeEditor
         End If
     End Sub
     Protected Sub DocumentLoad(ByVal FileName As String)
-        Dim MyFormatter As New BinaryFormatter
-        Dim MyStream As New FileStream(FileName, FileMode.Open)
+        Dim MyFormatter As New BinaryFormatter With {.Binder = New DocumentBinder}
         Dim MyList As List(Of DataBlock)
 
-        MyList = DirectCast(MyFormatter.Deserialize(MyStream), List(Of DataBlock))
+        Try
+            Using MyStream As New FileStream(FileName, FileMode.Open, FileAccess.Read)
+                MyList = DirectCast(MyFormatter.Deserialize(MyStream), List(Of DataBlock))
+            End Using
+        Catch ex As Runtime.Serialization.SerializationException
+            MessageBox.Show("Error opening file:  not a document or damaged")
+            Return
+        End Try
 
         env_Movables.DisposeChildren()
 
@@ -435,8 +451,6 @@ Public Class EnvelopeEditor
         Next
 
         Opened_FileName = FileName
-        MyStream.Close()
-        MyStream.Dispose()
 
         isTainted = False
         RefreshApp()
@@ -452,7 +466,7 @@ Public Class EnvelopeEditor
     Public Sub ContentChanged(ByRef movable As IMovable) Handles env_Movables.OnChange
         Taint()
     End Sub
-    Public Sub OrderChanged() Handles env_Movables.OnChangeOrder
+    Public Sub OrderChanged() Handles env_Movables.OnChangeOrder, env_Movables.OnRemove
         Taint()
     End Sub
     Public Sub EnvelopeChanged() Handles env_Document.Change
@@ -495,6 +509,7 @@ Public Class EnvelopeEditor
         Dim ppd As New PrintPreviewDialog
         ppd.Document = env_PrintSurface
         ppd.ShowDialog()
+        ppd.Dispose()
     End Sub
     Private Sub PrintEnvelope(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles env_PrintSurface.PrintPage
         'Obtain paper_Height and paper_Width in pixels assuming passed graphics were set to pixels
@@ -539,6 +554,7 @@ Public Class EnvelopeEditor
         Dim MyPen As Pen = DirectCast(Pens.White.Clone, Pen)
         MyPen.Width = 2
         e.Graphics.DrawRectangle(MyPen, 0, 0, env_Printable_Vertices.TotalWidth, env_Printable_Vertices.TotalHeight)
+        MyPen.Dispose()
 
         env_Shaper.SetSource(env_OnScreen_Vertices)
         auto_redraw = True

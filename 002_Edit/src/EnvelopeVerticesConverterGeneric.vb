@@ -211,7 +211,7 @@ Public MustInherit Class EnvelopeVerticesConverterGeneric
             bottom_left_area_width = env_Convert.SourceUnitToTargetUnitX(.BottomLeftBoxWidth)
             bottom_reentrance = env_Convert.SourceUnitToTargetUnitY(.BottomMaskHeight)
             stamp_height = env_Convert.SourceUnitToTargetUnitY(.StampHeight)
-            stamp_width = env_Convert.SourceUnitToTargetUnitY(.StampWidth)
+            stamp_width = env_Convert.SourceUnitToTargetUnitX(.StampWidth)
 
 
         End With

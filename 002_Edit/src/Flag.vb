@@ -65,6 +65,14 @@ End Class
         Next
         Return temp
     End Function
+    Public Sub New()
+    End Sub
+    ''' <summary>
+    ''' Needed so the Dictionary base can be rebuilt on deserialization.
+    ''' </summary>
+    Protected Sub New(ByVal info As Runtime.Serialization.SerializationInfo, ByVal context As Runtime.Serialization.StreamingContext)
+        MyBase.New(info, context)
+    End Sub
 End Class
 <Serializable()> Public Class FlagPreset
     Private my_name As String

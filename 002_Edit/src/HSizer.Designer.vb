@@ -9,6 +9,7 @@ Partial Class HSizer
                 If (Not (components) Is Nothing) Then
                     components.Dispose()
                 End If
+                m_Pen.Dispose()
             End If
         Finally
             MyBase.Dispose(disposing)

@@ -26,7 +26,7 @@ Public Class HSizer
     Private m_Quality As SmoothingMode = SmoothingMode.AntiAlias
     Private m_Measure As String = "Unknown"
     Private m_Font As Font
-    Private m_FontColor As Color
+    Private m_FontColor As Color = Color.Blue
     Private m_Angle As Single = 0
 
     ''' <summary>
@@ -54,6 +54,7 @@ Public Class HSizer
     <System.ComponentModel.Category("Metrics")> Property MeasureColor As Color
         Set(ByVal value As Color)
             Me.m_FontColor = value
+            Me.Refresh()
         End Set
         Get
             Return Me.m_FontColor
@@ -157,7 +158,9 @@ Public Class HSizer
             ' Ritraslazione
             e.Graphics.TranslateTransform(-m_Font_W, -m_Font_H * 2, MatrixOrder.Prepend)
             ' Disegno la stringa
-            e.Graphics.DrawString(m_Measure, m_Font, Brushes.Blue, 0, 0)
+            Using MeasureBrush As New SolidBrush(m_FontColor)
+                e.Graphics.DrawString(m_Measure, m_Font, MeasureBrush, 0, 0)
+            End Using
             ' reset del sistema di coordinate
             e.Graphics.ResetTransform()
         End If

@@ -257,6 +257,8 @@ Friend Module ImageFunctions
         ReDim Preserve Corners(2)
 
         gr_n.DrawImage(bit, Corners)
+        gr_n.Dispose()
+        bit.Dispose()
         ImageRender = bit_n
 
     End Function
@@ -267,6 +269,7 @@ Friend Module ImageFunctions
 
         LarghezzaSource = bit.Width
         AltezzaSource = bit.Height
+        bit.Dispose()
         ' Order must be upper-left, upper-right, lower-left, lower-right, since ImageRender
         ' hands the first three to DrawImage.
         Punti = {New Drawing.Point(0, 0),

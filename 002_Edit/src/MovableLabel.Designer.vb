@@ -1,12 +1,14 @@
 Partial Class MovableLabel
 
-    Public Sub Dispose()
-        If m_ResizedToScreenLabelImage IsNot Nothing Then m_ResizedToScreenLabelImage.Dispose()
-        If m_RenderedText IsNot Nothing Then m_RenderedText.Dispose()
-        If m_OriginalLabelImage IsNot Nothing Then m_OriginalLabelImage.Dispose()
-        ' Off the shared converter, so a later zoom does not redraw the freed images.
-        m_Convert = Nothing
-        MyBase.Dispose()
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If m_ResizedToScreenLabelImage IsNot Nothing Then m_ResizedToScreenLabelImage.Dispose()
+            If m_RenderedText IsNot Nothing Then m_RenderedText.Dispose()
+            If m_OriginalLabelImage IsNot Nothing Then m_OriginalLabelImage.Dispose()
+            ' Off the shared converter, so a later zoom does not redraw the freed images.
+            m_Convert = Nothing
+        End If
+        MyBase.Dispose(disposing)
     End Sub
 
     Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip

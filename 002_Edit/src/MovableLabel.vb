@@ -334,7 +334,7 @@ Imports System.Runtime.Serialization
         copy_vertices(2) = topright
         Dim result As New List(Of PointF)
         For Each item As PointF In copy_vertices
-            result.Add(New Point(item.X + Position.X, item.Y + Position.Y))
+            result.Add(New PointF(item.X + Position.X, item.Y + Position.Y))
         Next
         result.Add(result(0))
         Return result.ToArray
@@ -351,7 +351,7 @@ Imports System.Runtime.Serialization
         Dim copy_vertices() As PointF = CType(m_Doc_VerticesF.Clone, PointF())
         Dim result As New List(Of PointF)
         For Each item As PointF In copy_vertices
-            result.Add(New Point(item.X + Position.X, item.Y + Position.Y))
+            result.Add(New PointF(item.X + Position.X, item.Y + Position.Y))
         Next
         Return result.ToArray
     End Function
@@ -380,7 +380,7 @@ Imports System.Runtime.Serialization
         copy_vertices(2) = topright
         Dim result As New List(Of PointF)
         For Each item As PointF In copy_vertices
-            result.Add(New Point(item.X + Location.X, item.Y + Location.Y))
+            result.Add(New PointF(item.X + Location.X, item.Y + Location.Y))
         Next
         result.Add(result(0))
         Return result.ToArray
@@ -463,6 +463,7 @@ Imports System.Runtime.Serialization
         m_Doc_Vertices = CType(m_Resized_Document_ImageVertices.Clone, Point())
         m_Doc_VerticesF = ImageFunctions.RectangleRotateF(m_Doc_Vertices, m_Direction * m_Rotation)
         ImageFunctions.RectangleRotate(m_Doc_Vertices, m_Direction * m_Rotation)
+        If m_RenderedText IsNot Nothing Then m_RenderedText.Dispose()
         m_RenderedText = ImageFunctions.ImageRender(m_ResizedToScreenLabelImage, m_Screen_Vertices)
         RaiseEvent doLabelPositioning()
     End Sub
@@ -513,6 +514,9 @@ Imports System.Runtime.Serialization
             If linelen > maxwidth Then maxwidth = linelen
             currenty += fontsize
         Next
+        renderedtext_Graphics.Dispose()
+        renderedtext.Dispose()
+        localfont.Dispose()
         currenty += m_FinalLineSpacing
         ' A Bitmap cannot have a zero or negative size. With no lines, the height is initial -
         ' spacing + final, which is 0 - 30 + 30 = 0 with the defaults. Both the height and
@@ -522,6 +526,7 @@ Imports System.Runtime.Serialization
         m_OriginalLabelImage.SetResolution(DocumentResolution, DocumentResolution)
         graph = Graphics.FromImage(m_OriginalLabelImage)
         graph.FillPath(brush, gpath)
+        brush.Dispose()
         m_OriginalImage_Doc_Height = m_OriginalLabelImage.Height
         m_OriginalImage_Doc_Width = m_OriginalLabelImage.Width
         graph.Dispose()
@@ -542,7 +547,7 @@ Imports System.Runtime.Serialization
         RaiseEvent doLabelRotate()
     End Sub
     Public Sub DrawOnScreen(ByRef drawBuffer As Graphics) Implements IMovable.DrawOnScreen
-        If m_OriginalLabelImage IsNot Nothing Then
+        If m_RenderedText IsNot Nothing Then
             drawBuffer.DrawImage(m_RenderedText, Me.Location)
         End If
     End Sub
@@ -767,7 +772,7 @@ Imports System.Runtime.Serialization
     End Function
 
     Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
-        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me.GetType)
+        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
     End Function
 
     Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter

@@ -8,16 +8,18 @@ Partial Class MovablePicture
     Friend WithEvents menu_SendToBack As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents menu_Delete As System.Windows.Forms.ToolStripMenuItem
 
-    Public Shadows Sub Dispose()
-        If Not (Me.m_OriginalImage Is Nothing) Then Me.m_OriginalImage.Dispose()
-        If Not (Me.m_ResizedImage Is Nothing) Then Me.m_ResizedImage.Dispose()
-        If Not (Me.m_ImageBuffer Is Nothing) Then Me.m_ImageBuffer.Dispose()
-        ' Off the shared converter, so a later zoom does not redraw the freed images.
-        Me.m_Convert = Nothing
-        If Me.IsManaged() Then
-            Me.m_Manager.ObjectChanged(Me)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (Me.m_OriginalImage Is Nothing) Then Me.m_OriginalImage.Dispose()
+            If Not (Me.m_ResizedImage Is Nothing) Then Me.m_ResizedImage.Dispose()
+            If Not (Me.m_ImageBuffer Is Nothing) Then Me.m_ImageBuffer.Dispose()
+            ' Off the shared converter, so a later zoom does not redraw the freed images.
+            Me.m_Convert = Nothing
+            If Me.IsManaged() Then
+                Me.m_Manager.ObjectChanged(Me)
+            End If
         End If
-        MyBase.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub InitializeComponent()

@@ -428,8 +428,7 @@ Partial Public Class MovablePicture
         locVertexArray(2) = coppia
         Dim tmpList As New List(Of PointF)
         For Each del As PointF In locVertexArray
-            ' Even the float outline is rounded to whole document points.
-            tmpList.Add(New Point(CInt(del.X + Me.Position.X), CInt(del.Y + Me.Position.Y)))
+            tmpList.Add(New PointF(del.X + Me.Position.X, del.Y + Me.Position.Y))
         Next
         tmpList.Add(tmpList(0))
         Return tmpList.ToArray()
@@ -451,7 +450,7 @@ Partial Public Class MovablePicture
         Dim locVertexArray As PointF() = CType(Me.m_Doc_VerticesF.Clone(), PointF())
         Dim tmpList As New List(Of PointF)
         For Each del As PointF In locVertexArray
-            tmpList.Add(New Point(CInt(del.X + Me.Position.X), CInt(del.Y + Me.Position.Y)))
+            tmpList.Add(New PointF(del.X + Me.Position.X, del.Y + Me.Position.Y))
         Next
         Return tmpList.ToArray()
     End Function
@@ -476,7 +475,7 @@ Partial Public Class MovablePicture
         locVertexArray(2) = coppia
         Dim tmpList As New List(Of PointF)
         For Each del As PointF In locVertexArray
-            tmpList.Add(New Point(CInt(del.X + Me.Location.X), CInt(del.Y + Me.Location.Y)))
+            tmpList.Add(New PointF(del.X + Me.Location.X, del.Y + Me.Location.Y))
         Next
         tmpList.Add(tmpList(0))
         Return tmpList.ToArray()
@@ -491,11 +490,11 @@ Partial Public Class MovablePicture
 
     ''' <summary>
     ''' Assigning Position to itself recomputes Location for the new screen scale from the
-    ''' unchanged document position. The image is then measured again.
+    ''' unchanged document position. The image, once there is one, is then measured again.
     ''' </summary>
     Private Sub RepositionAndResize() Handles m_Convert.ScreenScaleChange
         Me.Position = Me.Position
-        RaiseEvent doImageSizeAdaptation()
+        If Not (Me.m_OriginalImage Is Nothing) Then RaiseEvent doImageSizeAdaptation()
     End Sub
 #End Region
 #Region "Graphic display tools"
@@ -571,6 +570,7 @@ Partial Public Class MovablePicture
 
             Me.m_Doc_VerticesF = ImageFunctions.RectangleRotateF(Me.m_Doc_Vertices, Me.m_Direction * Me.m_Rotation)
             ImageFunctions.RectangleRotate(Me.m_Doc_Vertices, Me.m_Direction * Me.m_Rotation)
+            If Not (Me.m_ImageBuffer Is Nothing) Then Me.m_ImageBuffer.Dispose()
             Me.m_ImageBuffer = ImageFunctions.ImageRender(Me.m_ResizedImage, Me.m_Screen_Vertices)
             RaiseEvent doImagePositioning()
 
@@ -978,7 +978,7 @@ Partial Public Class MovablePicture
         Return System.ComponentModel.TypeDescriptor.GetClassName(Me.GetType())
     End Function
     Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
-        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me.GetType())
+        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
     End Function
     Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter
         Return System.ComponentModel.TypeDescriptor.GetConverter(Me.GetType())

@@ -12,6 +12,7 @@ Partial Class VSizer
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            If disposing Then m_Pen.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -25,7 +25,7 @@ Public Class VSizer
     ''' This starts as Nothing. Until MeasureFont is set, OnPaint draws the arrow but no label.
     ''' </summary>
     Private m_Font As Font
-    Private m_FontColor As Color
+    Private m_FontColor As Color = Color.Blue
     ''' <summary>
     ''' The value is in degrees, and -90 turns the label to read bottom to top along the vertical
     ''' arrow.
@@ -66,6 +66,7 @@ Public Class VSizer
         End Get
         Set(ByVal Value As Color)
             m_FontColor = Value
+            Me.Refresh()
         End Set
     End Property
 
@@ -181,7 +182,9 @@ Public Class VSizer
             e.Graphics.TranslateTransform(-halfWidth, -halfHeight * 2, System.Drawing.Drawing2D.MatrixOrder.Prepend)
 
             ' Draw the text.
-            e.Graphics.DrawString(m_Measure, m_Font, System.Drawing.Brushes.Blue, 0, 0)
+            Using MeasureBrush As New SolidBrush(m_FontColor)
+                e.Graphics.DrawString(m_Measure, m_Font, MeasureBrush, 0, 0)
+            End Using
 
             ' Reset the graphics transform.
             e.Graphics.ResetTransform()
