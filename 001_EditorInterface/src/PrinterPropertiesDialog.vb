@@ -63,16 +63,19 @@ Public Class PrinterPropertiesDialog
         pDevMode = Marshal.AllocHGlobal(cb)
 
         ' Fills the buffer sized above; passing the parent's handle makes the driver window
-        ' owned by that form.
-        DocumentProperties(fatherControl.Handle, IntPtr.Zero, _
+        ' owned by that form. The driver answers IDOK (1) only when the user accepts; after
+        ' Cancel the buffer holds nothing to apply, so the settings stay as they were.
+        Dim answer As Integer = DocumentProperties(fatherControl.Handle, IntPtr.Zero, _
             printerSettings.PrinterName, pDevMode, pDevModeIn, 14)
 
         ' Unlocked before the settings are read back and the handle is freed.
         GlobalUnlock(hDevMode)
-        printerSettings.SetHdevmode(pDevMode)
-        printerSettings.DefaultPageSettings.SetHdevmode(pDevMode)
+        If answer = 1 Then
+            printerSettings.SetHdevmode(pDevMode)
+            printerSettings.DefaultPageSettings.SetHdevmode(pDevMode)
+        End If
         GlobalFree(hDevMode)
-        ' Freed only after both SetHdevmode calls have read it.
+        ' Freed only after the SetHdevmode calls, when made, have read it.
         Marshal.FreeHGlobal(pDevMode)
     End Sub
 #Region "Microsoft Method"
