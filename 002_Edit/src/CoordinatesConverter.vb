@@ -26,7 +26,7 @@ Public Class CentimetersToScreenPoints
 
         ' The result is always whole points. For example, 2.5 cm gives 94 at 100% zoom and 189
         ' at 200%.
-        Return env_Convert.CentimetersToScreenPointsX(CSng(SourceUnit))
+        Return env_Convert.CentimetersToScreenPointsX(SourceUnit)
 
     End Function
 
@@ -69,7 +69,7 @@ Public Class CentimetersToDocPoints
 
     Public Function SourceUnitToTargetUnitX(ByVal SourceUnit As Single) As Single Implements IMeasureConvertible.SourceUnitToTargetUnitX
 
-        Return env_Convert.CentimetersToDocumentPoints(CSng(SourceUnit))
+        Return env_Convert.CentimetersToDocumentPoints(SourceUnit)
 
     End Function
 

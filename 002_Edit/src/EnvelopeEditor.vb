@@ -526,12 +526,12 @@ Public Class EnvelopeEditor
             e.Graphics.PageUnit = GraphicsUnit.Document
             If documentOrientationInverted Then
                 e.Graphics.RotateTransform(90.0)
-                e.Graphics.TranslateTransform(-printer_HardMarginY, env_PrintSurface.PrinterSettings.DefaultPageSettings.HardMarginX * 3 - (envelope_Height + envelope_X))
+                e.Graphics.TranslateTransform(-printer_HardMarginY, printer_HardMarginX - (envelope_Height + envelope_X))
                 e.Graphics.TranslateTransform(envelope_Width, envelope_Height)
                 e.Graphics.RotateTransform(180.0)
             Else
                 e.Graphics.RotateTransform(90.0)
-                e.Graphics.TranslateTransform(-printer_HardMarginY, env_PrintSurface.PrinterSettings.DefaultPageSettings.HardMarginX * 3 - (envelope_Height + envelope_X))
+                e.Graphics.TranslateTransform(-printer_HardMarginY, printer_HardMarginX - (envelope_Height + envelope_X))
             End If
         Else
             e.Graphics.PageUnit = GraphicsUnit.Document

@@ -125,15 +125,6 @@ Public Class HSizer
             New Point(Me.Width, (Me.Height / 2)),
             New Point(Me.Width - m_PointLength, (Me.Height / 2) - m_PointLength),
             New Point(Me.Width, (Me.Height / 2))}
-        Dim VRectangle() As Point = {
-            New Point((Me.Width / 2) + m_PointLength, m_PointLength), New Point((Me.Width / 2), 0),
-            New Point((Me.Width / 2) - m_PointLength, m_PointLength),
-            New Point((Me.Width / 2), 0),
-            New Point((Me.Width / 2), Me.Height),
-            New Point((Me.Width / 2) + m_PointLength, Me.Height - m_PointLength),
-            New Point((Me.Width / 2), Me.Height),
-            New Point((Me.Width / 2) - m_PointLength, Me.Height - m_PointLength),
-            New Point((Me.Width / 2), Me.Height)}
 
         ' Set before any drawing, so it applies to both the arrow and the label.
         e.Graphics.SmoothingMode = m_Quality

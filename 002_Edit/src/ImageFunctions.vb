@@ -290,7 +290,7 @@ Friend Module ImageFunctions
     ''' </summary>
     Function EnlargeInscriviblePolygon(ByVal Shape() As Point, ByVal Increment As Single) As Point()
         Dim currentTan As Double, output As New List(Of Point)
-        Dim CenterF As PointF, pointD As New PointF, newPointOnPerimeterF As New PointF
+        Dim CenterF As PointF, pointD As New PointF
         CenterF = GetBaricenterF(Shape)
         pointD.X = Shape(0).X - CenterF.X
         pointD.Y = Shape(0).Y - CenterF.Y
@@ -318,7 +318,7 @@ Friend Module ImageFunctions
     ''' </summary>
     Function EnlargePolygon(ByVal Shape() As Point, ByVal Increment As Single) As Point()
         Dim currentTan As Double, output As New List(Of Point)
-        Dim CenterF As PointF, pointD As New PointF, newPointOnPerimeterF As New PointF
+        Dim CenterF As PointF, pointD As New PointF
         CenterF = GetBaricenterF(Shape)
         ' A repeated closing vertex is left out of the centroid but still moved, so the output
         ' has as many points as Shape.

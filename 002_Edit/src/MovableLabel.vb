@@ -342,7 +342,7 @@ Imports System.Runtime.Serialization
     Public Function GetMyParallelogram() As Point()
         Dim copy_vertices() As Point = CType(m_Doc_Vertices.Clone, Point())
         Dim result As New List(Of Point)
-        For Each item As PointF In copy_vertices
+        For Each item As Point In copy_vertices
             result.Add(New Point(item.X + Position.X, item.Y + Position.Y))
         Next
         Return result.ToArray
@@ -650,7 +650,7 @@ Imports System.Runtime.Serialization
         m_Moving = True
     End Sub
     Private Sub MousePress_Right(ByRef pWhere As Point)
-        Me.ContextMenuStrip1.Show(CType(Me, System.Windows.Forms.Control), pWhere.X, pWhere.Y)
+        Me.ContextMenuStrip1.Show(Me, pWhere.X, pWhere.Y)
     End Sub
     Private Sub MousePress_Middle(ByRef pWhere As Point)
         m_Middle = True
@@ -825,14 +825,12 @@ Imports System.Runtime.Serialization
             names(7) = "Y"
         End If
 
-        Dim removequeue As New List(Of String)
         ' The collection starts with one Nothing entry. RemoveAt(0) drops it after the loop, so
         ' the result holds only the matched descriptors.
         Dim desiredproperties(0) As System.ComponentModel.PropertyDescriptor
         Dim modifiedpropertydescriptorcollection As New System.ComponentModel.PropertyDescriptorCollection(desiredproperties)
         For Each propertydescriptor As System.ComponentModel.PropertyDescriptor In pdc
-            removequeue.Add(propertydescriptor.Name.ToString)
-            If Array.IndexOf(Of String)(names, propertydescriptor.Name.ToString) > -1 Then
+            If Array.IndexOf(Of String)(names, propertydescriptor.Name) > -1 Then
                 modifiedpropertydescriptorcollection.Add(propertydescriptor)
             End If
 
@@ -919,12 +917,12 @@ Imports System.Runtime.Serialization
         Me.FontColor = CType(info.GetValue("Color", GetType(Color)), Color)
         ' Rotation is written as an Int32 but read with GetInt16. The stored value is always 0 to
         ' 359, so it fits.
-        Me.Rotation = CType(info.GetInt16("Rotation"), Int32) 'costante per compatibilta' col 1.1... 
+        Me.Rotation = info.GetInt16("Rotation") 'costante per compatibilta' col 1.1... 
         Me.Direction = CType(info.GetValue("Direction", GetType(DirectionEnum)), DirectionEnum)
         ' Setting Rotation and Direction can shift Position through ImagePositioning. The saved
         ' position is applied after them, so it replaces that shift.
         Me.Position = CType(info.GetValue("Position", Me.Position.GetType), Point)
-        Me.Nome = CType(info.GetString("Name"), String)
+        Me.Nome = info.GetString("Name")
     End Sub
 
     Public Function GetSerializer() As DataBlock

@@ -270,7 +270,7 @@ Partial Public Class MovablePicture
         Set(ByVal Ultimo As Single)
             Dim lastRatio As Single = Me.m_ScaleY / Me.m_ScaleX
             ' Scale has a floor of 1 percent. An entry of 0 or less becomes 0.01.
-            Me.m_ScaleX = CSng(Math.Max(0.01, CDbl(Ultimo / 100.0!)))
+            Me.m_ScaleX = CSng(Math.Max(0.01, Ultimo / 100.0!))
             If Me.m_JointScale = True Then
                 Me.m_ScaleY = Me.m_ScaleX * lastRatio
             End If
@@ -295,7 +295,7 @@ Partial Public Class MovablePicture
         End Get
         Set(ByVal Ultimo As Single)
             Dim lastRatio As Single = Me.m_ScaleX / Me.m_ScaleY
-            Me.m_ScaleY = CSng(Math.Max(0.01, CDbl(Ultimo / 100.0!)))
+            Me.m_ScaleY = CSng(Math.Max(0.01, Ultimo / 100.0!))
             If Me.m_JointScale = True Then
                 Me.m_ScaleX = Me.m_ScaleY * lastRatio
             End If
@@ -439,8 +439,8 @@ Partial Public Class MovablePicture
         Dim locVertexArray As Point() = CType(Me.m_Doc_Vertices.Clone(), Point())
 
         Dim tmpList As New List(Of Point)
-        For Each del As PointF In locVertexArray
-            tmpList.Add(New Point(CInt(del.X + Me.Position.X), CInt(del.Y + Me.Position.Y)))
+        For Each del As Point In locVertexArray
+            tmpList.Add(New Point(del.X + Me.Position.X, del.Y + Me.Position.Y))
         Next
 
         Return tmpList.ToArray()
@@ -1033,7 +1033,6 @@ Partial Public Class MovablePicture
             ' In the designer the basic control properties stay visible as well.
             KeepOnly = New String() {"Name", "Width", "Height", "Size", "Location", "X", "Y", "MantieniAspetto", "AltezzaCm", "LarghezzaCm", "Rotation", "Direction", "Vertex", "Source", "ScalaVerticale", "ScalaOrizzontale", "AltezzaPt", "LarghezzaPt", "FromLeftPt", "FromTopPt", "FromLeftCm", "FromTopCm"}
         End If
-        Dim Lista As New List(Of String)
         Dim descrittore(0) As System.ComponentModel.PropertyDescriptor
         ' The collection starts with one empty slot, which is removed after the loop, so only
         ' the kept descriptors are returned.
@@ -1041,10 +1040,9 @@ Partial Public Class MovablePicture
         Dim corrente As System.ComponentModel.PropertyDescriptor
 
         For Each corrente In pdc
-            Lista.Add(corrente.Name.ToString)
             ' Only names in KeepOnly reach the property grid. A new browsable property must be
             ' added to the list to appear.
-            If Array.IndexOf(KeepOnly, corrente.Name.ToString) > -1 Then
+            If Array.IndexOf(KeepOnly, corrente.Name) > -1 Then
                 coda.Add(corrente)
             End If
         Next
@@ -1104,7 +1102,7 @@ Partial Public Class MovablePicture
     Public Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext) Implements System.Runtime.Serialization.ISerializable.GetObjectData
         ' A version number is written first so the stored layout can be recognised when it is
         ' read.
-        info.AddValue("Version", CType(Version, Int16))
+        info.AddValue("Version", Version)
         info.AddValue("OriginalImage", Me.m_OriginalImage)
         info.AddValue("JointScale", Me.m_JointScale)
         info.AddValue("AltezzaPt", Me.AltezzaPt)

@@ -131,16 +131,6 @@ Public Class VSizer
 #End Region
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        Dim points() As Point = {New Point(m_PointLength, CInt(Me.Height / 2 + m_PointLength)), _
-                      New Point(0, CInt(Me.Height / 2)), _
-                      New Point(m_PointLength, CInt(Me.Height / 2 - m_PointLength)), _
-                      New Point(0, CInt(Me.Height / 2)), _
-                      New Point(Me.Width, CInt(Me.Height / 2)), _
-                      New Point(Me.Width - m_PointLength, CInt(Me.Height / 2 + m_PointLength)), _
-                      New Point(Me.Width, CInt(Me.Height / 2)), _
-                      New Point(Me.Width - m_PointLength, CInt(Me.Height / 2 - m_PointLength)), _
-                      New Point(Me.Width, CInt(Me.Height / 2))}
-
         ' The path doubles back through each tip so one DrawLines call draws both heads and the
         ' shaft. For example, with Width 40, Height 100 and length 5: (25,5) (20,0) (15,5) (20,0)
         ' (20,100) (25,95) (20,100) (15,95) (20,100).
@@ -154,11 +144,8 @@ Public Class VSizer
                       New Point(CInt(Me.Width / 2 - m_PointLength), Me.Height - m_PointLength), _
                       New Point(CInt(Me.Width / 2), Me.Height)}
 
-        Dim pointsF As Point() = points
-        Dim pointsF2 As Point() = points2
-
         e.Graphics.SmoothingMode = m_Quality
-        e.Graphics.DrawLines(m_Pen, pointsF2)
+        e.Graphics.DrawLines(m_Pen, points2)
 
         ' ========================================================
         ' Measure the size of the text you wish to draw.
