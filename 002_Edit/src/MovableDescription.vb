@@ -17,10 +17,9 @@ Public Class MovableDescription
     Private Const no_Nome As String = ""
     Private Const no_m_OriginalImage = Nothing
     ''' <summary>
-    ''' The default 2 equals Truth.isUndefined; StoreJointScale writes 1 or 0, the isTrue and
-    ''' isFalse values.
+    ''' Undefined until StoreJointScale writes isTrue or isFalse.
     ''' </summary>
-    Private Const no_m_JointScale As Int32 = 2
+    Private Const no_m_JointScale As Int32 = Truth.isUndefined
     Private Const no_m_Z_Order As Int32 = -1
     ''' <summary>
     ''' Differs from the -1 default, so the two Z-order states can be told apart.
@@ -76,9 +75,9 @@ Public Class MovableDescription
 
     Public Sub StoreJointScale()
         If Me.oPointer.MantieniAspetto = True Then
-            Me.m_JointScale = 1
+            Me.m_JointScale = Truth.isTrue
         Else
-            Me.m_JointScale = 0
+            Me.m_JointScale = Truth.isFalse
         End If
 
     End Sub

@@ -24,11 +24,11 @@ Imports System.Runtime.Serialization
     Private Const PtPerInch As Integer = 72
     Private m_InitialLineSpacing As Int32 = 0
     ''' <summary>
-    ''' 300 / 10 is 30 document units. That is 30 pixels in the 300 dpi text bitmap, a tenth of an
-    ''' inch.
+    ''' DocumentResolution / 10 is 30 document units. That is 30 pixels in the 300 dpi text
+    ''' bitmap, a tenth of an inch.
     ''' </summary>
-    Private m_LineSpacing As Int32 = 300 / 10
-    Private m_FinalLineSpacing As Int32 = 300 / 10
+    Private m_LineSpacing As Int32 = DocumentResolution / 10
+    Private m_FinalLineSpacing As Int32 = DocumentResolution / 10
     Private Const m_MaxGap As Integer = 300
     Private Const MaxSize As Integer = 283
     Private Const WM_SetRedraw As Int32 = &HB
@@ -440,7 +440,7 @@ Imports System.Runtime.Serialization
         Else
             ' -2 marks an unmanaged label. It is distinct from the -1 that IndexOf returns when a
             ' manager does not list it.
-            Return -2
+            Return MovableDescription.m_Z_Order_Out_Of_Document
         End If
     End Function
     ''' <summary>

@@ -541,7 +541,7 @@ Partial Public Class MovablePicture
         End If
         ' Returns -2 when unmanaged, which keeps it apart from the -1 IndexOf gives for a
         ' manager that does not list this object.
-        Return -2
+        Return MovableDescription.m_Z_Order_Out_Of_Document
 
     End Function
     ''' <summary>
@@ -712,7 +712,7 @@ Partial Public Class MovablePicture
         Else
             Me.Pause()
             ' One notch turns the picture 5 degrees. A backward notch gives -5.
-            Dim dOffset As Integer = CInt(e.Delta * 5 / 120)
+            Dim dOffset As Integer = CInt(e.Delta * MovablePicture.angularIncrement / 120)
 
             Me.Rotation += dOffset
 
@@ -835,7 +835,7 @@ Partial Public Class MovablePicture
     Public Sub MoveRight()
         Me.Pause()
         ' Each arrow press moves 5 document points.
-        Me.Position = New Point(Me.Position.X + 5, Me.Position.Y)
+        Me.Position = New Point(Me.Position.X + KeyMoveIncrement, Me.Position.Y)
         Me.Parent.Refresh()
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
@@ -844,7 +844,7 @@ Partial Public Class MovablePicture
     End Sub
     Public Sub MoveLeft()
         Me.Pause()
-        Me.Position = New Point(Me.Position.X - 5, Me.Position.Y)
+        Me.Position = New Point(Me.Position.X - KeyMoveIncrement, Me.Position.Y)
         Me.Parent.Refresh()
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
@@ -853,7 +853,7 @@ Partial Public Class MovablePicture
     End Sub
     Public Sub MoveDown()
         Me.Pause()
-        Me.Position = New Point(Me.Position.X, Me.Position.Y + 5)
+        Me.Position = New Point(Me.Position.X, Me.Position.Y + KeyMoveIncrement)
         Me.Parent.Refresh()
         If Me.IsManaged() Then
 
@@ -863,7 +863,7 @@ Partial Public Class MovablePicture
     End Sub
     Public Sub MoveUp()
         Me.Pause()
-        Me.Position = New Point(Me.Position.X, Me.Position.Y - 5)
+        Me.Position = New Point(Me.Position.X, Me.Position.Y - KeyMoveIncrement)
         Me.Parent.Refresh()
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
@@ -877,10 +877,10 @@ Partial Public Class MovablePicture
         ' X itself. Otherwise the ratio is reapplied by hand: X 50 and Y 25 become Y 25.5 and
         ' X 51.
         If Me.MantieniAspetto Then
-            Me.ScalaVerticale = Me.ScalaVerticale + 0.5!
+            Me.ScalaVerticale = Me.ScalaVerticale + KeyResizeIncrement
         Else
             Dim lastRatio As Single = Me.m_ScaleX / Me.m_ScaleY
-            Me.ScalaVerticale = Me.ScalaVerticale + 0.5!
+            Me.ScalaVerticale = Me.ScalaVerticale + KeyResizeIncrement
             Me.ScalaOrizzontale = Me.ScalaVerticale * lastRatio
         End If
 
@@ -895,10 +895,10 @@ Partial Public Class MovablePicture
     Public Sub SizeDown()
         Me.Pause()
         If Me.MantieniAspetto Then
-            Me.ScalaVerticale = Me.ScalaVerticale - 0.5!
+            Me.ScalaVerticale = Me.ScalaVerticale - KeyResizeIncrement
         Else
             Dim lastRatio As Single = Me.m_ScaleX / Me.m_ScaleY
-            Me.ScalaVerticale = Me.ScalaVerticale - 0.5!
+            Me.ScalaVerticale = Me.ScalaVerticale - KeyResizeIncrement
             Me.ScalaOrizzontale = Me.ScalaVerticale * lastRatio
         End If
 
@@ -912,7 +912,7 @@ Partial Public Class MovablePicture
     Private Sub RotateMore()
         Me.Pause()
         ' Each key press turns the picture 5 degrees. Rotation wraps past 0 and 360.
-        Me.Rotation += 5
+        Me.Rotation += angularIncrement
         Me.Parent.Refresh()
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
@@ -921,7 +921,7 @@ Partial Public Class MovablePicture
     End Sub
     Private Sub RotateLess()
         Me.Pause()
-        Me.Rotation -= 5
+        Me.Rotation -= angularIncrement
         Me.Parent.Refresh()
         If Me.IsManaged() Then
             Me.m_Manager.ObjectChanged(Me)
