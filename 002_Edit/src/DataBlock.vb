@@ -35,11 +35,11 @@
 
             If Not my_data Is Nothing Then
 
-                Dim tv As String = value.GetType.ToString
+                Dim typeName As String = value.GetType.ToString
 
                 ' The match is on the exact runtime type name, so a subclass of a listed type
                 ' is recorded as Unknown.
-                Select Case tv
+                Select Case typeName
                     Case GetType(EnvelopeCentimetric).ToString
                         my_type = DataBlockType.Envelope
                     Case GetType(MovablePicture).ToString

@@ -213,22 +213,22 @@ Public Class EnvelopeEditor
             For Each o As IMovable In env_Movables.List
                 o.DrawOnScreen(g)
             Next
-            Dim cs As IMovable = env_Movables.GetSelection
-            If Not cs Is Nothing Then
+            Dim selected As IMovable = env_Movables.GetSelection
+            If Not selected Is Nothing Then
                 Select Case edit_Mode
                     Case EditMode.HandlingBox
                         Dim MyPen As Pen = DirectCast(Pens.BlueViolet.Clone, Pen)
                         MyPen.DashStyle = DashStyle.Dash
                         MyPen.Color = Color.Gray
                         MyPen.Width = 1
-                        g.DrawLines(MyPen, cs.GetMyControlShapeF)
+                        g.DrawLines(MyPen, selected.GetMyControlShapeF)
                         MyPen.Dispose()
                     Case EditMode.Outline
                         Dim MyPen As Pen = DirectCast(Pens.BlueViolet.Clone, Pen)
                         MyPen.DashStyle = DashStyle.Dash
                         MyPen.Color = Color.Gray
                         MyPen.Width = 1
-                        Dim MyPath As PointF() = cs.GetMyShapeF
+                        Dim MyPath As PointF() = selected.GetMyShapeF
                         Dim MyScaledPath As New List(Of PointF)
                         For Each pt As PointF In MyPath
                             pt.X = env_Convert.DocumentToScreenPointsX(pt.X)
@@ -242,7 +242,7 @@ Public Class EnvelopeEditor
                         MyPen.DashStyle = DashStyle.Dash
                         MyPen.Color = Color.Gray
                         MyPen.Width = 1
-                        Dim MyPath As PointF() = cs.GetMyShapeF
+                        Dim MyPath As PointF() = selected.GetMyShapeF
                         Dim MyScaledPath As New List(Of PointF)
                         For Each pt As PointF In MyPath
                             pt.X = env_Convert.DocumentToScreenPointsX(pt.X)
@@ -250,12 +250,12 @@ Public Class EnvelopeEditor
                             MyScaledPath.Add(pt)
                         Next
                         g.DrawLines(MyPen, MyScaledPath.ToArray)
-                        Dim second As Boolean = True
+                        Dim first As Boolean = True
                         Dim leftMost As PointF, topMost As PointF
                         For Each pt As PointF In MyScaledPath
-                            If second Then
+                            If first Then
                                 leftMost = pt : topMost = pt
-                                second = False
+                                first = False
                             Else
                                 If leftMost.X > pt.X Then leftMost = pt
                                 If topMost.Y > pt.Y Then topMost = pt
@@ -281,12 +281,12 @@ Public Class EnvelopeEditor
 
     'Method for GUI
     Private Sub Focus_When_Chosen() Handles env_Movables.OnActivate
-        Dim cllb As Control = DirectCast(env_Movables.GetSelection, Control)
-        cllb.Focus()
+        Dim chosen As Control = DirectCast(env_Movables.GetSelection, Control)
+        chosen.Focus()
     End Sub
     Public Sub Activate_Clicked_Object(ByVal sender As Object, ByVal e As MouseEventArgs, ByVal onScreen As Point) Handles env_Movables.OnMouseClick
-        Dim cllb As IMovable = Get_Target(onScreen)
-        If Not cllb Is Nothing Then env_Movables.Choose(cllb)
+        Dim target As IMovable = Get_Target(onScreen)
+        If Not target Is Nothing Then env_Movables.Choose(target)
     End Sub
 
     Public Function Get_Target(ByVal onScreen As Point) As IMovable

@@ -116,7 +116,7 @@ Public Class HSizer
         ' to the tip, then across to the right tip and its barbs, returning to the tip after
         ' each. Height / 2 is a Double rounded to the nearest even Integer, so a height of 25
         ' puts the line at y = 12.
-        Dim HRectangle() As Point = {
+        Dim arrow() As Point = {
             New Point(m_PointLength, (Me.Height / 2) + m_PointLength), New Point(0, (Me.Height / 2)),
             New Point(m_PointLength, (Me.Height / 2) - m_PointLength),
             New Point(0, (Me.Height / 2)),
@@ -128,7 +128,7 @@ Public Class HSizer
 
         ' Set before any drawing, so it applies to both the arrow and the label.
         e.Graphics.SmoothingMode = m_Quality
-        e.Graphics.DrawLines(m_Pen, HRectangle)
+        e.Graphics.DrawLines(m_Pen, arrow)
         ' m_Font starts as Nothing, so no text is drawn until MeasureFont is set.
         If m_Font IsNot Nothing Then
             ' Half the text height; the offset below uses twice this, which is the full

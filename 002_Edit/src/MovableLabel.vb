@@ -100,9 +100,9 @@ Imports System.Runtime.Serialization
             ' VB Mod keeps the sign of the dividend, so negative results are shifted up. For
             ' example, -30 becomes 330, 725 becomes 5 and -720 becomes 0. The stored angle is
             ' always 0 to 359.
-            Dim izero As Int32 = value Mod 360
-            If izero < 0 Then izero = 360 + izero
-            m_Rotation = izero
+            Dim angle As Int32 = value Mod 360
+            If angle < 0 Then angle = 360 + angle
+            m_Rotation = angle
             RaiseEvent doLabelRotate()
             UpdateAllProperties()
         End Set
@@ -311,14 +311,14 @@ Imports System.Runtime.Serialization
 #End Region
 
     Public Function GetMyShape() As Point() Implements IMovable.GetMyShape
-        Dim topright As Point
+        Dim lowerRight As Point
         Dim copy_vertices() As Point = CType(m_Doc_Vertices.Clone, Point())
         ' The first three vertices are in the order DrawImage needs for a parallelogram:
         ' upper-left, upper-right, lower-left. Swapping the last two puts the corners in order
         ' round the outline, and repeating the first point closes it.
-        topright = copy_vertices(3)
+        lowerRight = copy_vertices(3)
         copy_vertices(3) = copy_vertices(2)
-        copy_vertices(2) = topright
+        copy_vertices(2) = lowerRight
         Dim result As New List(Of Point)
         For Each item As Point In copy_vertices
             result.Add(New Point(item.X + Position.X, item.Y + Position.Y))
@@ -327,11 +327,11 @@ Imports System.Runtime.Serialization
         Return result.ToArray
     End Function
     Public Function GetMyShapeF() As PointF() Implements IMovable.GetMyShapeF
-        Dim topright As PointF
+        Dim lowerRight As PointF
         Dim copy_vertices() As PointF = CType(m_Doc_VerticesF.Clone, PointF())
-        topright = copy_vertices(3)
+        lowerRight = copy_vertices(3)
         copy_vertices(3) = copy_vertices(2)
-        copy_vertices(2) = topright
+        copy_vertices(2) = lowerRight
         Dim result As New List(Of PointF)
         For Each item As PointF In copy_vertices
             result.Add(New PointF(item.X + Position.X, item.Y + Position.Y))
@@ -360,11 +360,11 @@ Imports System.Runtime.Serialization
     ''' points.
     ''' </summary>
     Public Function GetMyScreenShape() As Point()
-        Dim topright As Point
+        Dim lowerRight As Point
         Dim copy_vertices() As Point = CType(m_Screen_Vertices.Clone, Point())
-        topright = copy_vertices(3)
+        lowerRight = copy_vertices(3)
         copy_vertices(3) = copy_vertices(2)
-        copy_vertices(2) = topright
+        copy_vertices(2) = lowerRight
         Dim result As New List(Of Point)
         For Each item As Point In copy_vertices
             result.Add(New Point(item.X + Location.X, item.Y + Location.Y))
@@ -373,11 +373,11 @@ Imports System.Runtime.Serialization
         Return result.ToArray
     End Function
     Public Function GetMyScreenShapeF() As PointF()
-        Dim topright As PointF
+        Dim lowerRight As PointF
         Dim copy_vertices() As PointF = CType(m_Screen_VerticesF.Clone, PointF())
-        topright = copy_vertices(3)
+        lowerRight = copy_vertices(3)
         copy_vertices(3) = copy_vertices(2)
-        copy_vertices(2) = topright
+        copy_vertices(2) = lowerRight
         Dim result As New List(Of PointF)
         For Each item As PointF In copy_vertices
             result.Add(New PointF(item.X + Location.X, item.Y + Location.Y))

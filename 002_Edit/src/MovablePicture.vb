@@ -410,12 +410,12 @@ Partial Public Class MovablePicture
         ' DrawImage expects for its three-point form. Swapping 2 and 3 turns that into
         ' perimeter order.
         Dim locVertexArray As Point() = CType(Me.m_Doc_Vertices.Clone(), Point())
-        Dim coppia As Point = locVertexArray(3)
+        Dim lowerRight As Point = locVertexArray(3)
         locVertexArray(3) = locVertexArray(2)
-        locVertexArray(2) = coppia
+        locVertexArray(2) = lowerRight
         Dim tmpList As New List(Of Point)
-        For Each del As Point In locVertexArray
-            tmpList.Add(New Point(del.X + Me.Position.X, del.Y + Me.Position.Y))
+        For Each corner As Point In locVertexArray
+            tmpList.Add(New Point(corner.X + Me.Position.X, corner.Y + Me.Position.Y))
         Next
         ' Repeats the first corner at the end, so the closed outline has five points.
         tmpList.Add(tmpList(0))
@@ -423,12 +423,12 @@ Partial Public Class MovablePicture
     End Function
     Public Function GetMyShapeF() As PointF() Implements IMovable.GetMyShapeF
         Dim locVertexArray As PointF() = CType(Me.m_Doc_VerticesF.Clone(), PointF())
-        Dim coppia As PointF = locVertexArray(3)
+        Dim lowerRight As PointF = locVertexArray(3)
         locVertexArray(3) = locVertexArray(2)
-        locVertexArray(2) = coppia
+        locVertexArray(2) = lowerRight
         Dim tmpList As New List(Of PointF)
-        For Each del As PointF In locVertexArray
-            tmpList.Add(New PointF(del.X + Me.Position.X, del.Y + Me.Position.Y))
+        For Each corner As PointF In locVertexArray
+            tmpList.Add(New PointF(corner.X + Me.Position.X, corner.Y + Me.Position.Y))
         Next
         tmpList.Add(tmpList(0))
         Return tmpList.ToArray()
@@ -439,8 +439,8 @@ Partial Public Class MovablePicture
         Dim locVertexArray As Point() = CType(Me.m_Doc_Vertices.Clone(), Point())
 
         Dim tmpList As New List(Of Point)
-        For Each del As Point In locVertexArray
-            tmpList.Add(New Point(del.X + Me.Position.X, del.Y + Me.Position.Y))
+        For Each corner As Point In locVertexArray
+            tmpList.Add(New Point(corner.X + Me.Position.X, corner.Y + Me.Position.Y))
         Next
 
         Return tmpList.ToArray()
@@ -449,20 +449,20 @@ Partial Public Class MovablePicture
     Public Function GetMyParallelogramF() As PointF()
         Dim locVertexArray As PointF() = CType(Me.m_Doc_VerticesF.Clone(), PointF())
         Dim tmpList As New List(Of PointF)
-        For Each del As PointF In locVertexArray
-            tmpList.Add(New PointF(del.X + Me.Position.X, del.Y + Me.Position.Y))
+        For Each corner As PointF In locVertexArray
+            tmpList.Add(New PointF(corner.X + Me.Position.X, corner.Y + Me.Position.Y))
         Next
         Return tmpList.ToArray()
     End Function
 
     Public Function GetMyScreenShape() As Point()
         Dim locVertexArray As Point() = CType(Me.m_Screen_Vertices.Clone(), Point())
-        Dim coppia As Point = locVertexArray(3)
+        Dim lowerRight As Point = locVertexArray(3)
         locVertexArray(3) = locVertexArray(2)
-        locVertexArray(2) = coppia
+        locVertexArray(2) = lowerRight
         Dim tmpList As New List(Of Point)
-        For Each del As Point In locVertexArray
-            tmpList.Add(New Point(del.X + Me.Location.X, del.Y + Me.Location.Y))
+        For Each corner As Point In locVertexArray
+            tmpList.Add(New Point(corner.X + Me.Location.X, corner.Y + Me.Location.Y))
         Next
         tmpList.Add(tmpList(0))
         Return tmpList.ToArray()
@@ -470,12 +470,12 @@ Partial Public Class MovablePicture
 
     Public Function GetMyScreenShapeF() As PointF()
         Dim locVertexArray As PointF() = CType(Me.m_Screen_VerticesF.Clone(), PointF())
-        Dim coppia As PointF = locVertexArray(3)
+        Dim lowerRight As PointF = locVertexArray(3)
         locVertexArray(3) = locVertexArray(2)
-        locVertexArray(2) = coppia
+        locVertexArray(2) = lowerRight
         Dim tmpList As New List(Of PointF)
-        For Each del As PointF In locVertexArray
-            tmpList.Add(New PointF(del.X + Me.Location.X, del.Y + Me.Location.Y))
+        For Each corner As PointF In locVertexArray
+            tmpList.Add(New PointF(corner.X + Me.Location.X, corner.Y + Me.Location.Y))
         Next
         tmpList.Add(tmpList(0))
         Return tmpList.ToArray()

@@ -134,7 +134,7 @@ Public Class VSizer
         ' The path doubles back through each tip so one DrawLines call draws both heads and the
         ' shaft. For example, with Width 40, Height 100 and length 5: (25,5) (20,0) (15,5) (20,0)
         ' (20,100) (25,95) (20,100) (15,95) (20,100).
-        Dim points2() As Point = {New Point(CInt(Me.Width / 2 + m_PointLength), m_PointLength), _
+        Dim arrow() As Point = {New Point(CInt(Me.Width / 2 + m_PointLength), m_PointLength), _
                       New Point(CInt(Me.Width / 2), 0), _
                       New Point(CInt(Me.Width / 2 - m_PointLength), m_PointLength), _
                       New Point(CInt(Me.Width / 2), 0), _
@@ -145,7 +145,7 @@ Public Class VSizer
                       New Point(CInt(Me.Width / 2), Me.Height)}
 
         e.Graphics.SmoothingMode = m_Quality
-        e.Graphics.DrawLines(m_Pen, points2)
+        e.Graphics.DrawLines(m_Pen, arrow)
 
         ' ========================================================
         ' Measure the size of the text you wish to draw.
