@@ -249,8 +249,8 @@ Partial Public Class EnvelopeCentimetric : Inherits Edit.EnvelopeDataProvider
         Me.stamp_width = 7
         Me.bottom_left_area_height = 2.5
         Me.bottom_left_area_width = 9.5
-        ' 1.5 cm, exposed as BottomMaskHeight.
-        Me.bottom_reentrance = 3 / 2
+        ' Exposed as BottomMaskHeight.
+        Me.bottom_reentrance = 1.5
         Me.with_mask = True
         RaiseEvent Resize()
         RaiseEvent Change()

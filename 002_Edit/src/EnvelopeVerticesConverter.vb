@@ -1,6 +1,3 @@
-Imports Commons
-Imports Commons.Utilities
-
 'taketh base measures and producth others
 
 

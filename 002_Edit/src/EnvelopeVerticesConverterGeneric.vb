@@ -1,6 +1,3 @@
-Imports Commons
-Imports Commons.Utilities
-Imports Commons.Physics
 Imports System.ComponentModel
 
 Public Class EnvelopeVerticesProvider
@@ -163,7 +160,7 @@ Public MustInherit Class EnvelopeVerticesConverterGeneric
         If ZoomSensible Then DoRescaleOnScreen()
     End Sub
 
-    Public ReadOnly Property HasTransparentMask() As Boolean
+    Public Shadows ReadOnly Property HasTransparentMask() As Boolean
         Get
             ' Not binds looser than =, so this reads Not (x = 0) and any nonzero value counts as
             ' true. Needs a model.

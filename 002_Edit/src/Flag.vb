@@ -1,4 +1,3 @@
-Imports Commons
 <Serializable()> Public Class FlagCollection
     Inherits Dictionary(Of String, Boolean)
     Implements ICloneable
