@@ -261,9 +261,9 @@ Public Class EnvelopeEditor
                                 If topMost.Y > pt.Y Then topMost = pt
                             End If
                         Next
-                        Dim p As New PointF(leftMost.X, topMost.Y)
-                        g.DrawLine(MyPen, topMost, p)
-                        g.DrawLine(MyPen, leftMost, p)
+                        Dim origin As New PointF(leftMost.X, topMost.Y)
+                        g.DrawLine(MyPen, topMost, origin)
+                        g.DrawLine(MyPen, leftMost, origin)
                         MyPen.Dispose()
                 End Select
             End If
@@ -333,8 +333,8 @@ Public Class EnvelopeEditor
         Try
             Dim bmp As Bitmap = Bitmap.FromFile(imageFileName, True)
             Dim splitted As String() = imageFileName.Split("\"c, "/"c)
-            Dim Name As String = splitted(splitted.Length - 1)
-            Dim Ans As MovablePicture = env_Document.AddImage(bmp, Name)
+            Dim imageName As String = splitted(splitted.Length - 1)
+            Dim Ans As MovablePicture = env_Document.AddImage(bmp, imageName)
             Ans.Parent = Me
         Catch ex As System.IO.FileNotFoundException
             MessageBox.Show("Error opening file:  cannot access specified file")

@@ -133,8 +133,8 @@ Public Class HSizer
         If m_Font IsNot Nothing Then
             ' Half the text height; the offset below uses twice this, which is the full
             ' height.
-            Dim m_Font_H As Single = (e.Graphics.MeasureString(m_Measure, m_Font).Height / 2)
-            Dim m_Font_W As Single = (e.Graphics.MeasureString(m_Measure, m_Font).Width / 2)
+            Dim halfHeight As Single = (e.Graphics.MeasureString(m_Measure, m_Font).Height / 2)
+            Dim halfWidth As Single = (e.Graphics.MeasureString(m_Measure, m_Font).Width / 2)
             ' With Prepend the last transform reaches the text first. The text is moved left
             ' by half its width and up by its full height, then rotated, then moved to the
             ' control centre. This puts its bottom centre on the centre point; a 40 x 14 label
@@ -147,7 +147,7 @@ Public Class HSizer
             ' Rotazione
             e.Graphics.RotateTransform(m_Angle, MatrixOrder.Prepend)
             ' Ritraslazione
-            e.Graphics.TranslateTransform(-m_Font_W, -m_Font_H * 2, MatrixOrder.Prepend)
+            e.Graphics.TranslateTransform(-halfWidth, -halfHeight * 2, MatrixOrder.Prepend)
             ' Disegno la stringa
             Using MeasureBrush As New SolidBrush(m_FontColor)
                 e.Graphics.DrawString(m_Measure, m_Font, MeasureBrush, 0, 0)

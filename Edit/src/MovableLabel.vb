@@ -482,7 +482,6 @@ Imports System.Runtime.Serialization
     Private Sub TextRender() Handles Me.doLabelRender
         Dim graph As Graphics
         Dim gpath As New GraphicsPath
-        Dim labeltext As String = ""
         Dim linelen As Int32
         Dim brush As New SolidBrush(m_Color)
         ' This is the em size in pixels of a 300 dpi bitmap. The default 10 mm font is about 28.35

@@ -814,13 +814,13 @@ Partial Public Class MovablePicture
             ' The drag only moves the picture while the cursor is inside the parent's client
             ' area. The manager is still notified outside it.
             Dim viewside As Point = Me.Parent.PointToClient(Windows.Forms.Cursor.Position)
-            Dim relati As Point = New Point(viewside.X - Me.m_CursorOffset.X, viewside.Y - Me.m_CursorOffset.Y)
+            Dim relative As Point = New Point(viewside.X - Me.m_CursorOffset.X, viewside.Y - Me.m_CursorOffset.Y)
             If viewside.X > 0 And viewside.Y > 0 And viewside.X < Me.Parent.Width And viewside.Y < Me.Parent.Height Then
 
                 Me.Pause()
                 ' Screen coordinates go back to document points, so Position stays the stored
                 ' truth and Location is derived from it.
-                Me.Position = New Point(Me.m_Convert.ScreenXToDocumentPoints(relati.X), Me.m_Convert.ScreenYToDocumentPoints(relati.Y))
+                Me.Position = New Point(Me.m_Convert.ScreenXToDocumentPoints(relative.X), Me.m_Convert.ScreenYToDocumentPoints(relative.Y))
                 Me.Parent.Refresh()
                 Me.Restart()
             End If
