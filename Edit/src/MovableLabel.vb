@@ -521,6 +521,7 @@ Imports System.Runtime.Serialization
         ' spacing + final, which is 0 - 30 + 30 = 0 with the defaults. Both the height and
         ' maxwidth (which starts at 10) are kept at 10 or more.
         If currenty < 10 Then currenty = 10
+        If m_OriginalLabelImage IsNot Nothing Then m_OriginalLabelImage.Dispose()
         m_OriginalLabelImage = New Bitmap(maxwidth, currenty)
         m_OriginalLabelImage.SetResolution(DocumentResolution, DocumentResolution)
         graph = Graphics.FromImage(m_OriginalLabelImage)
