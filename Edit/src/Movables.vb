@@ -112,11 +112,8 @@ Public Class Movables
     ''' </summary>
     Public Sub DisposeChildren()
         For Each movable As IMovable In m_List.ToArray()
-            If TypeOf movable Is MovablePicture Then
-                DirectCast(movable, MovablePicture).Dispose()
-            ElseIf TypeOf movable Is MovableLabel Then
-                DirectCast(movable, MovableLabel).Dispose()
-            End If
+            Dim disposable As IDisposable = TryCast(movable, IDisposable)
+            If disposable IsNot Nothing Then disposable.Dispose()
         Next
         m_List.Clear()
         m_Selection = Nothing
